@@ -52,6 +52,7 @@ namespace Interpreter
             // This must run before the file is read. If it ran afterwards, the defaults would
             // overwrite the translated entries.
             InitDefault();
+            FileLanguage = System.IO.Path.Combine(ApplicationPath, FileLanguage);
             if (My.MyProject.Computer.FileSystem.FileExists(FileLanguage))
             {
                 Microsoft.VisualBasic.FileSystem.FileOpen(fileNumber, FileLanguage, OpenMode.Input, OpenAccess.Default, OpenShare.Default, -1);
