@@ -171,7 +171,7 @@ Class ACQ_ChArray
             Me.CampY = BScan.CampY
             Me.XCell = BScan.XCell
             col.Add(BScan)
-        ElseIf BScan.YOffset > col.Item(col.Count).YOffset() Then
+        ElseIf BScan.YOffset > col.Item(col.Count).YOffset Then
             col.Add(BScan)
         Else
             i = 1
@@ -240,7 +240,7 @@ Class ACQ_ChArray
         IdX = CInt((X - Me.BScans(1).XOffset) / Me.BScans(1).XCell + 1.0F)
 
         CampX = 0
-        If (IdX > 0 And IdX <= Me.BScans(1).CampX() And IdX <= Me.BScans(Me.NBscans).CampX()) Then
+        If (IdX > 0 And IdX <= Me.BScans(1).CampX And IdX <= Me.BScans(Me.NBscans).CampX) Then
             CampX = Me.NBscans
             CampDepth = CInt((DepthMax - DepthMin) / Me.BScans(1).YCell + 1)
             ReDim Depth(CampDepth)
@@ -451,7 +451,7 @@ Class ACQ_ChArray
 
             For i = 1 To Me.NBscans
                 j = (i - 1) * Me.CampY
-                If (Me.BScans(i).Valid()) Then
+                If (Me.BScans(i).Valid) Then
                     ' Standard-processed data (type 2) for channel i fills Mat from offset
                     ' (i-1)*CampY.
                     Me.MySweeps(i).Data_GetArray(2, j, Me.Mat)
@@ -460,7 +460,7 @@ Class ACQ_ChArray
 
             'Applicazione attenuazione matrice
             For i = 1 To Me.NBscans
-                If (Me.BScans(i).Valid()) Then
+                If (Me.BScans(i).Valid) Then
                     ' Passing element 1 by reference hands the DLL the address of the 1-based
                     ' data.
                     Me.MigrationTDAll(Me.NBscans, Me.CampY, Me.IdSample1, Me.CampY, Me.YOffset(i), Me.YOffset(1), Me.Mat(1), Me.MySweeps(i).MigratedData(1))
@@ -576,7 +576,7 @@ Class ACQ_ChArray
                 Next
 
                 For i = 1 To Me.NBscans
-                    If Me.BScans(i).Valid() Then
+                    If Me.BScans(i).Valid Then
                         ' Averages type-3 data over the valid channels into MeanValue;
                         ' Process_BackGroundRemoval below receives that profile.
                         Me.MySweeps(i).Data_GetAverageArray(3, i, Me.MeanValue)
@@ -586,7 +586,7 @@ Class ACQ_ChArray
             End If
 
             For i = 1 To Me.NBscans
-                If Me.BScans(i).Valid() Then
+                If Me.BScans(i).Valid Then
                     Me.MySweeps(i).Process_BackGroundRemoval(3, Me.MeanValue, True)
                 End If
             Next
@@ -610,8 +610,8 @@ Class ACQ_ChArray
         If Enabled Then
             ' The spacing of the first two channels is passed as the cross-track cell, so at
             ' least two channels are required.
-            XCell = Me.BScans(2).YOffset - Me.BScans(1).YOffset()
-            XMax = Me.BScans(Me.NBscans).YOffset - Me.BScans(1).YOffset()
+            XCell = Me.BScans(2).YOffset - Me.BScans(1).YOffset
+            XMax = Me.BScans(Me.NBscans).YOffset - Me.BScans(1).YOffset
             XOffset = 0.0F
             IdSample2 = CInt(Math.Min(MyVar.MaxDepth / Me.BScans(1).YCell, Me.CampY))
             'Creo il caricatore monodimensionale

@@ -1051,7 +1051,7 @@ Public Class DataManager
     End Sub
 
     Public Sub SetHDConverterApplication()
-        ApplicationType = ApplicationTypes.HDCONVERTER
+        ApplicationType = HDConverterApp
     End Sub
 
     Public Sub ResetCache()

@@ -25,11 +25,11 @@ Class DataStore
         If Comments Is Nothing Then
             If FileSave = "" Then
                 ' The name is fixed by the first Save; later calls reuse it.
-                FileSave = ApplicationPath & "\temp\" & TimeOfDay & ".dat"
+                FileSave = Utility.ApplicationPath & "\temp\" & TimeOfDay & ".dat"
             End If
         Else
             If FileSave = "" Then
-                FileSave = ApplicationPath & "\temp\" & TimeOfDay & "_" & Comments.Count & ".dat"
+                FileSave = Utility.ApplicationPath & "\temp\" & TimeOfDay & "_" & Comments.Count & ".dat"
             End If
 
             'Comments

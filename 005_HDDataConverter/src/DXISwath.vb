@@ -246,7 +246,7 @@ Public Class DXISwath
             ReDim XH(0)
             ReDim YH(0)
             ReDim ZH(0)
-            MyDataManager.GetTrajectory(NValidMarckers, PositionStamp, XH, YH, ZH, DataType, Nothing)
+            MyDataManager.GetTrajectory(NValidMarckers, Nothing, PositionStamp, XH, YH, ZH, Nothing, Nothing)
 
             Markers.Clear()
 
