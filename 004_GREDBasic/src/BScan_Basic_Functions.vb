@@ -1085,7 +1085,7 @@ Public Class BScan_Basic_Functions
 
         ChDir(ApplicationPath)
         Call SetName(FileNameData, Len(FileNameData))
-        Call WriteDataHD3File(CampX, CampY, Data(0))
+        Call WriteDataHD3File(CampX, CampY, Data(1))
 
         ' scrive header nel file da BSCAN .HD3
         FileNumberHDR_ = FreeFile()
@@ -1174,7 +1174,7 @@ Public Class BScan_Basic_Functions
             TrCoord, LrCoord, XOffsetMounting, TSoilSample, _
             IdSwat, IdScan, IdChannel, _
             PropVel, XCell, _
-            YTimeCell, AD_Offset, Data(0))
+            YTimeCell, AD_Offset, Data(1))
 
         ' scrive header nel file da BSCAN .HDR
         Call WriteHeaderDT(DirR, Len(DirR))
@@ -1206,7 +1206,7 @@ Public Class BScan_Basic_Functions
             IdSWeepIn2 = CampX
             ' Extensions starting with V are files written by File_SaveHD3.
             If UCase(Mid(Ext, 1, 1)) = "V" Then
-                Call LoadFromHD3File(CampX, CampY, Data(0))
+                Call LoadFromHD3File(CampX, CampY, Data(1))
 
             Else
                 ' For the full range 1..CampX the mirrored range is the same. The sweeps are
@@ -1228,7 +1228,7 @@ Public Class BScan_Basic_Functions
             ReDim Data0(Camp0)
             ReDim Data(CampAll)
             If UCase(Mid(Ext, 1, 1)) = "V" Then
-                Call LoadFromHD3File(CampX0, CampY, Data0(0))
+                Call LoadFromHD3File(CampX0, CampY, Data0(1))
             Else
                 If InvertedDirection Then
                     Temp = IdSWeepIn1
@@ -1360,7 +1360,7 @@ Public Class BScan_Basic_Functions
             LCoord = YOffset
         End If
         ' Marker codes for this piece start at MkrByte(IdSweep1), one per sweep.
-        WriteFileDTMkrs(CampUsed, CampY, YTx, XTx, YRx, XRx, FreqTx, AlphaTx, AlphaRx, TCoord, LCoord, JStartSweep, TSoilSample, IdSwat, IdScan, IdChannel, PropVel, XCell, YTimeCell, AD_Offset, MkrByte(IdSweep1), SweepOut(0))
+        WriteFileDTMkrs(CampUsed, CampY, YTx, XTx, YRx, XRx, FreqTx, AlphaTx, AlphaRx, TCoord, LCoord, JStartSweep, TSoilSample, IdSwat, IdScan, IdChannel, PropVel, XCell, YTimeCell, AD_Offset, MkrByte(IdSweep1), SweepOut(1))
 
         WriteHeaderDT(FileName, Len(FileName))
 
