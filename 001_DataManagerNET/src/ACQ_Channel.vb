@@ -1078,6 +1078,7 @@ Class ACQ_Channel
                             If .StndProcessedData(i) > Threshold2 Then PLessThreshold2 = True
                         Next
                     End With
+                    If (POverThreshold And NLessThreshold2) Or (NOverThreshold And PLessThreshold2) Then TestStatus = 0
                 End If
 
                 ' *************************************

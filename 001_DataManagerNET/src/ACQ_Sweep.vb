@@ -76,8 +76,8 @@ Friend Class ACQ_Sweep
     Public Sub Data_Init(ByVal Id_Channel As Integer, ByVal Y_Time_Cell As Single, ByVal New_Camp As Integer)
         IdChannel = Id_Channel
         YTimeCell = Y_Time_Cell
-        ' Worked example: YTimeCell = 1E-10 gives YCell = 1E-10 * 1E8 / 2 = 0.005 m per sample.
-        YCell = YTimeCell * 100000000.0# / 2.0#
+        ' Worked example: YTimeCell = 1E-10 with StandardPropVel 1E8 gives YCell = 0.005 m per sample.
+        YCell = YTimeCell * MyVar.StandardPropVel / 2.0#
         Camp = New_Camp
         ReDim RawData(Camp)
         ReDim StndProcessedData(Camp)

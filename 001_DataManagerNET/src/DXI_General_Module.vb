@@ -170,7 +170,7 @@ Friend Module DXI_General_Module
     Index = 281
     'for each active channel
     For J = 1 To nChannels
-      If nSamplers(J) > 0 Then
+      If Channels(J).NSamples > 0 Then
         Buffer = System.Text.Encoding.Default.GetBytes("CH")  'ID CH
         DataBytes(Index + 1) = Buffer(0)
         DataBytes(Index + 2) = Buffer(1)
@@ -181,7 +181,7 @@ Friend Module DXI_General_Module
         If MyDataType = 4 Then
           Buffer = BitConverter.GetBytes(MyVar.NumLayersForDetection(J))
         Else
-          Buffer = BitConverter.GetBytes(nSamplers(J))
+          Buffer = BitConverter.GetBytes(Channels(J).NSamples)
         End If
         DataBytes(Index + 5) = Buffer(0)
         DataBytes(Index + 6) = Buffer(1)
@@ -210,7 +210,7 @@ Friend Module DXI_General_Module
 
       'Step name
       For i = 1 To 128
-        If i < Len(ProcessingSteps.Item(J)) Then
+        If i <= Len(ProcessingSteps.Item(J)) Then
           Step_ = Mid(ProcessingSteps.Item(J), i, 1)
           Buffer = System.Text.Encoding.Default.GetBytes(Step_)
           DataBytes(Index + i) = Buffer(0)

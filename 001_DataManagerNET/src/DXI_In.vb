@@ -284,7 +284,7 @@ Public Class DXI_In
                 IdSweep = IdSweep + 1
             Else
                 '   Other channel, continue
-                ActualRec = ActualRec + 10 + nSamplers(IdChannel) * SingleDataBytes
+                ActualRec = ActualRec + 10 + nSamplers(IdFromFile) * SingleDataBytes
             End If
 
         End While
@@ -350,7 +350,7 @@ Public Class DXI_In
                 IdSweep = IdSweep + 1
             Else
                 '   Other channel, continue
-                ActualRec = ActualRec + 10 + nSamplers(IdChannel) * SingleDataBytes
+                ActualRec = ActualRec + 10 + nSamplers(IdFromFile) * SingleDataBytes
             End If
 
         End While
@@ -874,7 +874,7 @@ Public Class DXI_In
 
 
         '   Check if it is the first call
-        If FileListReady Then
+        If FileListReady Or ResetCache Or UsedIdSwath <> IdSwath Or UsedDataType <> DataType Then
             '   First time create  the data file list and read
             '   the header information
             If Path Is Nothing Then Exit Function

@@ -148,10 +148,10 @@ Friend Class DXI_Swath
         If NScans = 0 Then
             NScans = NScans + 1
             MyScans(NScans) = New DXI_Scan
+            MyScans(NScans).MyDataType = MyDataType
             MyScans(NScans).Init(SystemConfig, _
                                MaxSamplersForSweep, _
                                  ProcessingSteps, MyVar.ZonePath, MySwath, NScans)
-            MyScans(NScans).MyDataType = MyDataType
             LastScan = MyScans(NScans)
 
         Else
@@ -163,11 +163,11 @@ Friend Class DXI_Swath
                 NScans = NScans + 1
                 MyScans(NScans) = New DXI_Scan ' in realt se lo dimentichiamo qui non Viene rilasciato
                 LastScan = MyScans(NScans)
+                LastScan.MyDataType = MyDataType
                 LastScan.Init(SystemConfig, _
                               MaxSamplersForSweep, _
                               ProcessingSteps, MyVar.ZonePath, _
                               MyScans(NScans - 1))
-                LastScan.MyDataType = MyDataType
                 For i = NScans - 2 To 1 Step -1  ' Get Rid of old Scans
                     MyScans(i).ResetData(NScans - 3)
                 Next
@@ -207,8 +207,7 @@ Friend Class DXI_Swath
     ''' <summary>
     ''' SynthType 0 copies every sample of each sweep. Type 1 writes one value per sweep, the
     ''' largest absolute sample. Type 2 writes one value per sweep, the mean absolute sample.
-    ''' Writes start at IdOffset + 1, because the offset is advanced before each write; slot
-    ''' IdOffset receives TmpJ2Buffer(0).
+    ''' Writes start at IdOffset + 1, because the offset is advanced before each write.
     ''' </summary>
     Private Sub GetData(ByVal SynthType As Integer, _
                         ByVal IdChannel As Integer, _
@@ -261,7 +260,6 @@ Friend Class DXI_Swath
 
 
             Next
-            J2Buffer(IdOffset) = TmpJ2Buffer(0)
 
             Select Case SynthType
                 Case 1
@@ -763,6 +761,7 @@ Friend Class DXI_Swath
                 ' The buffer is channel-major and 1-based, with Camp_X values per channel: 3
                 ' channels over 50 sweeps give 150 slots, all cleared first.
                 Camp_X = IdSweepMax - IdSweepMin + 1
+                LastX1 = XOffset(IdChannel2) + (IdSweepMin - 1) * XCell(IdChannel2) : LastX2 = LastX1 + (Camp_X - 1) * XCell(IdChannel2)
                 Campo = Camp_X * MyChannelArray.Channels.Count
                 ReDim J2Buffer(Campo)
                 For IdCempo = 1 To Campo

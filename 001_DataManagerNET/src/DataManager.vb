@@ -62,6 +62,7 @@ Public Class DataManager
         ProjectName = Project_Name
         ZonePath = Zone_Path
         ZoneName = Zone_Name
+        MyVar.ZonePath = ZonePath
         ' The zone folder must exist before ReviewModule scans it.
         If Directory.Exists(ZonePath) = False Then Directory.CreateDirectory(ZonePath)
         Call ReviewModule.Init(MySystemConfig, AcqRadarPull, ZonePath)
@@ -992,6 +993,10 @@ Public Class DataManager
         PostProcessingActive = True
         SwathToBeProcessed = IdSwath
         Call StartACQ()
+        ' The recording's clock synchronisation, from its .pos file, lets AddSweep take the sweeps.
+        Dim Pos As New TrajectoryManager
+        Call Pos.RestoreFromFile(MySystemConfig, ZonePath & "\Swath_" & Mid$(10000 + IdSwath, 2) & ".pos")
+        Call SynchronizeClock(Pos.ReferenceTimeStamp, CInt(Pos.ReferenceRadarTimeStamp * 100000.0))
         For I = 0 To FileInfo.Count - 1
             ' Every raw file is replayed, and ReloadThisFile keeps only those whose header carries
             ' this swath id.
@@ -1025,6 +1030,7 @@ Public Class DataManager
             ' Sweeps with channel ids outside 1 to Count are skipped.
             Do While NBytes > 0
                 NBytes = MyHeader.GetSweep(NBytes, Path, Detected, IdChannel, ClockCounter, WheelStepCounter, J2Buffer)
+                Code = IIf(Detected, 2, 0)
                 If IdChannel > 0 And IdChannel <= MySystemConfig.Channels.Count Then
                     Call Me.AddSweep(IdChannel, Code, ClockCounter, WheelStepCounter, J2Buffer)
                 End If

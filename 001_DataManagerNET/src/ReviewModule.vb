@@ -548,7 +548,7 @@ Module ReviewModule
             End If
             IdSweepFirst = CS_Idsweep1(IdMarker1)
             CampX = CS_Idsweep2(IdMarker2 - 1) - IdSweepFirst + 1
-            CampX = Math.Min(CampX, CS.CampX)
+            CampX = Math.Min(CampX, CS.CampX - IdSweepFirst + 1)
             ' ChannelsArray is 0-based while IdArray is 1-based.
             CampY = MySystemConfig.ChannelsArray(IdArray - 1).Channels.count
             ReDim J2buffer(CampY * CampX)
@@ -562,7 +562,7 @@ Module ReviewModule
                         ' output groups each channel's CampX sweeps together. With CS.CampX 100
                         ' and CS.CampY 8, plane 3, sweep 2, channel 1 reads index 1600 + 8 + 1 =
                         ' 1609.
-                        j2 = (IdSweep1 - 1) * CampY + j + NSamp
+                        j2 = (IdSweepFirst + IdSweep1 - 2) * CampY + j + NSamp
                         ' The output holds the maximum over the selected depth planes for each
                         ' channel and sweep. J2buffer starts at zero, so a cell whose values are
                         ' all negative stays 0.

@@ -51,7 +51,7 @@ Public Class ScanFileInfo
 
     End Sub
 
-    Public Function CheckData(Id_Swath As Integer, Data_Type As Integer, Id_Channel As Integer, Id_Sweep_Min As Integer, Id_Sweep_Max As Integer) As Boolean
+    Public Function CheckData(Id_Swath As Integer, Data_Type As Integer, Id_Channel As Integer, ByRef Id_Sweep_Min As Integer, ByRef Id_Sweep_Max As Integer) As Boolean
         ''' <summary>
         ''' Verifica se le informazioni contenute in Dxi_Request sono contenute nelle info sul file
         ''' </summary>
