@@ -99,10 +99,10 @@ Friend Module DXI_General_Module
 
     ' Mid(1000000 + Index, 2) gives a six-digit zero-padded number, so Index 7 becomes "000007".
     ' The loop takes the first free number, so existing scan files are never overwritten.
-    FileScan = MyVar.ZonePath & "\" & MyType & Mid(1000000 + Index, 2) & ".scan"
+    FileScan = MyVar.ZonePath & "\" & MyType & Mid(1000000 + Index, 2) & ".Scan"
     While My.Computer.FileSystem.FileExists(FileScan)
       Index += 1
-      FileScan = MyVar.ZonePath & "\" & MyType & Mid(1000000 + Index, 2) & ".scan"
+      FileScan = MyVar.ZonePath & "\" & MyType & Mid(1000000 + Index, 2) & ".Scan"
     End While
 
     '******

@@ -432,7 +432,7 @@ Public Class DataManager
             End If
         Next I
 
-        FileName = ZonePath & "\swath_" & Mid$(10000 + IdSwath, 2)
+        FileName = ZonePath & "\Swath_" & Mid$(10000 + IdSwath, 2)
         If My.Computer.FileSystem.DirectoryExists(FileName) = True Then
             My.Computer.FileSystem.DeleteDirectory(FileName, FileIO.DeleteDirectoryOption.DeleteAllContents)
         End If
@@ -942,7 +942,7 @@ Public Class DataManager
         Dim FileCh As Integer
         Dim FileName As String
 
-        ScanDirectory = ZonePath & "\" & "swath_" & Mid$(10000 + IdSwath, 2, 4)
+        ScanDirectory = ZonePath & "\" & "Swath_" & Mid$(10000 + IdSwath, 2, 4)
         ' Nothing is done for id 0 or when the swath directory already exists, because its C-scan
         ' files are taken to be already written.
         If IdSwath = 0 Or My.Computer.FileSystem.DirectoryExists(ScanDirectory) = True Then Exit Sub
@@ -981,7 +981,7 @@ Public Class DataManager
     Public Sub ProcessThisSwath(ByVal IdSwath As Integer)
         Dim I As Integer
 
-        Dim FileInfo = My.Computer.FileSystem.GetFiles(ZonePath, FileIO.SearchOption.SearchTopLevelOnly, "RAW*.SCAN")
+        Dim FileInfo = My.Computer.FileSystem.GetFiles(ZonePath, FileIO.SearchOption.SearchTopLevelOnly, "RAW*.Scan")
         Dim File = ZonePath & "\Log" & Mid$(10000 + IdSwath, 2) & ".txt"
 
         ' Nothing is done when there are no RAW*.SCAN files or when the swath's log file exists.

@@ -660,7 +660,7 @@ Module ReviewModule
         If Array Is Nothing Then
             Exit Sub
         End If
-        PathOut = Path + "\" + "swath_" + Mid(CStr(10000 + IdSwath), 2)
+        PathOut = Path + "\" + "Swath_" + Mid(CStr(10000 + IdSwath), 2)
         ReDim IdCScan(512)
         ReDim J2Buffer(0)
         My.Computer.FileSystem.CreateDirectory(PathOut)
