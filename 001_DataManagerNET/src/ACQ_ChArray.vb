@@ -375,6 +375,7 @@ Class ACQ_ChArray
             ' XOffset 0.5 gives 1.5. Because X is ByRef, this also resets the caller's
             ' CurrentXMigration.
             X = (Me.MySweeps(1).IndexSWeep - 1) * Me.BScans(1).XCell + Me.BScans(1).XOffset
+            Me.ApplyProcessShynt(X)
 
             If RestartX Then
                 X = X0

@@ -162,7 +162,9 @@ Public Class Detection_Pipe
         Init(Pipe.MyId, Pipe.MyScore, Pipe.MyDirection, Pipe.MyNPoints)
 
         MeanTCoord = Pipe.MeanTCoord
+        MeanLCoord = Pipe.MeanLCoord
         MeanDepth = Pipe.MeanDepth
+        MyMaxIndexX = Pipe.MyMaxIndexX
 
         For ic = 1 To MyNPoints
             MyTCoord(ic) = Pipe.MyTCoord(ic)

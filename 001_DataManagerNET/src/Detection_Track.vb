@@ -168,8 +168,8 @@ Friend Class Detection_Track
       i0 += 1
       For IndexY = i0 To MyDetectionLayer.CampY
 
-        If Not TrackTPipe(2, Reverse, IndexX, IndexY, ByteValue, Score) Then  'we have found it from 'above', we try it from 'bottom'
-          TrackTPipe(1, Reverse, IndexX, IndexY, ByteValue, Score)
+        If Not TrackTPipe(2, Reverse, Index_X, IndexY, ByteValue, Score) Then  'we have found it from 'above', we try it from 'bottom'
+          TrackTPipe(1, Reverse, Index_X, IndexY, ByteValue, Score)
         End If
 
       Next IndexY
@@ -235,7 +235,7 @@ Friend Class Detection_Track
 
     Else
 
-      Check_T_Pipe_Width = True
+      Check_T_Pipe_Width = False
 
     End If
 

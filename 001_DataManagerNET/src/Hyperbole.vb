@@ -74,6 +74,7 @@ Public Class Hyperbole
         ' Inverse of the sweep index computed from X.
         X = XStart + (Top.IdSweep - 1) * Channel.XCell
         Depth = samplesDepth(Top.IdSample)
+        If Top.value > 0 Then PropVel = Top.value
     End Sub
     Public Function FindTop(ByVal IdSweep As Integer, ByVal IdSample As Integer) As Marker
         Dim Change As Single = 0
@@ -114,8 +115,7 @@ Public Class Hyperbole
             ' the shared Points and rectangle fields.
             System.Windows.Forms.Application.DoEvents()
             If Change >= 3 Then
-                Dim PropVel As Single
-                PropVel = ExtimatePropVel(MyChannel, Top.IdSweep, Top.IdSample)
+                Top.value = ExtimatePropVel(MyChannel, Top.IdSweep, Top.IdSample)
                 System.Windows.Forms.Application.DoEvents()
             End If
         Loop

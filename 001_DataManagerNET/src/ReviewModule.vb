@@ -709,7 +709,15 @@ Module ReviewModule
                 Y1 = 0
                 Y2 = (NCScan - 1) * CampYOut
                 DXIin.WriteHeaderCScan(Path1, CampX, NChannels, NCScan, YCell, Res, CampYOut, TimeStamp)
+                For i = 1 To FilesScan.Count
+                    If FilesScan(i).IdSwath = IdSwath And FilesScan(i).DataType = 4 Then
+                        DXIin.ReadHeader(FilesScan(i).Filename)
+                        DXIin.Load(FilesScan(i).Filename)
+                        DXIin.GetCScan(Array, X1, X2, 0, 0, 25, CampX, J2Buffer)
+                    End If
+                Next i
                 DXIin.WriteFileCScan(Path1, CampX, NChannels, 25, J2Buffer)
+                ReDim J2Buffer(CampX * NChannels)
             End If
             ' Plane i covers depths [(i-1)·step, i·step), and every scan file is applied before
             ' the plane is written.

@@ -160,8 +160,7 @@ Friend Class Swath
     End Sub
 
     ''' <summary>
-    ''' If writing data type 1 fails, nothing else is written and 0 is returned. Data type 4 is
-    ''' never closed here.
+    ''' If writing data type 1 fails, nothing else is written and 0 is returned.
     ''' </summary>
     Public Function EndAcquisition() As Integer
         'returns 0 =Nessun Errore 1= faulty header 2=ridimensionemento canali sovrapposti 3= apertura riadattata
@@ -169,7 +168,7 @@ Friend Class Swath
         Dim Message As Integer = 0
         If Result Then
             Dim IndexData As Integer
-            For IndexData = 2 To 3
+            For IndexData = 2 To 4
                 MyData(IndexData).WriteEndAcq()
             Next
             Dim FileHandle As Integer = FreeFile()
