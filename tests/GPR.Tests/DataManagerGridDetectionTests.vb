@@ -99,4 +99,99 @@ Public Class DataManagerGridDetectionTests
         Dm.GetLastPosition(TS, XL, YL, ZL, UtmZone, North)
     End Sub
 
+    ''' <summary>
+    ''' Runs EditProcessingParameters; while its modal dialog is open, a timer hands the dialog
+    ''' to Act once (Act must end by pressing one of the dialog's buttons).
+    ''' </summary>
+    Private Shared Sub EditWithDialog(ByVal Dm As DataManager, ByVal Act As Action(Of Form))
+        Dim Timer As New Timer With {.Interval = 100}
+        AddHandler Timer.Tick, Sub()
+                                   For Each F As Form In Application.OpenForms
+                                       If F.GetType().Name = "ACQ_Form_Process_Setting" And F.Visible Then
+                                           Timer.Stop()
+                                           Act(F)
+                                           Exit For
+                                       End If
+                                   Next
+                               End Sub
+        Timer.Start()
+        Dm.EditProcessingParameters()
+        Timer.Dispose()
+    End Sub
+
+    Private Shared Function Find(ByVal F As Form, ByVal Name As String) As Control
+        Return F.Controls.Find(Name, True)(0)
+    End Function
+
+    ''' <summary>Opens the dialog, reads one page field and closes it without applying.</summary>
+    Private Shared Function ShownValue(ByVal Dm As DataManager, ByVal Name As String) As String
+        Dim Text As String = Nothing
+        EditWithDialog(Dm, Sub(F)
+                               Text = If(TypeOf Find(F, Name) Is Button, CStr(Find(F, Name).Tag), Find(F, Name).Text)
+                               CType(Find(F, "CommandClose"), Button).PerformClick()
+                           End Sub)
+        Return Text
+    End Function
+
+    <Fact>
+    Public Sub ProcessingDialogSettingsReachProcessSettingsWhenConfirmed()
+        Dim Zone As String = Nothing
+        Dim Dm As DataManager = NewManager(2, Zone)
+        Assert.Equal("FALSE", ShownValue(Dm, "Button4_GainSTC"))
+        EditWithDialog(Dm, Sub(F)
+                               Find(F, "TextThreshold").Text = "12"
+                               CType(Find(F, "Button4_GainSTC"), Button).PerformClick()
+                               CType(Find(F, "CommandApply"), Button).PerformClick()
+                           End Sub)
+        Assert.Equal(12.0, Val(ShownValue(Dm, "TextThreshold")))
+        Assert.Equal("TRUE", ShownValue(Dm, "Button4_GainSTC"))
+        ' Closing without confirming leaves the settings as they were.
+        EditWithDialog(Dm, Sub(F)
+                               Find(F, "TextThreshold").Text = "20"
+                               CType(Find(F, "CommandClose"), Button).PerformClick()
+                           End Sub)
+        Assert.Equal(12.0, Val(ShownValue(Dm, "TextThreshold")))
+    End Sub
+
+    <Fact>
+    Public Sub ProcessingCommandsVelocityAndFusionProfile()
+        Dim Zone As String = Nothing
+        Dim Dm As DataManager = NewManager(2, Zone)
+        Try
+            Dm.SetProcessingParameter("HH 600 DETECTION F 2 9 100 3")
+            Dm.SetProcessingParameter("MAX_DEPTH 1.5")
+            Assert.Equal(9.0, Val(ShownValue(Dm, "TextThreshold")))
+            Assert.Equal(1.5, Val(ShownValue(Dm, "TextMaxDepth")))
+
+            Dm.SetPropvel(120000000.0!)
+            Assert.Equal(120000000.0!, Dm.GetPropvel())
+
+            Dm.EnableInternalPositioning(True)
+            Dm.StartACQ()
+            RecordSweeps(Dm, 2)
+            Dm.EndACQ()
+            Dm.SelectSwath(1)
+            Dim CampX, CampDepth As Integer
+            Dim XMin, XCell, DepthMin, DepthCell As Single
+            Dm.GetBscanInfo(1, 2, CampX, XMin, XCell, CampDepth, DepthMin, DepthCell)
+            Dm.SetPropvel(60000000.0!)
+            Dim DepthCellSlow As Single
+            Dm.GetBscanInfo(1, 2, CampX, XMin, XCell, CampDepth, DepthMin, DepthCellSlow)
+            Assert.Equal(2.0!, DepthCell / DepthCellSlow, 3)
+
+            ' All weight on the first channel: the fused B-scan is the first channel's.
+            Dm.SetFusionProfile(1, New Single() {0, 0}, New Single() {0, 1})
+            Dim X1 As Single = 1.0!, X2 As Single = 4.0!
+            Dim Depth() As Single = Nothing
+            Dim Single1() As Short = Nothing, Fused() As Short = Nothing
+            Dm.GetBscan(1, 2, X1, X2, 0, 1, CampX, CampDepth, Depth, Single1)
+            X1 = 1.0! : X2 = 4.0!
+            Dm.GetBscan(1, 2, 2, X1, X2, 0, 1, CampX, CampDepth, Depth, Fused)
+            Assert.Equal(Single1(CampDepth * 10 + 5), Fused(CampDepth * 10 + 5))
+        Finally
+            Dm.SetProcessingParameter("MAX_DEPTH 2")
+            Dm.SetFusionProfile(1, New Single() {0, 0}, New Single() {0, 0.5!})
+        End Try
+    End Sub
+
 End Class
