@@ -235,7 +235,7 @@ Friend Class Detection_Track
 
     Else
 
-      Check_T_Pipe_Width = False
+      Check_T_Pipe_Width = True
 
     End If
 

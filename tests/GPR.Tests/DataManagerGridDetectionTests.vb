@@ -35,7 +35,7 @@ Public Class DataManagerGridDetectionTests
         For I = 3 To 6
             Buffer(I) = CShort(If(I Mod 2 = 0, 12000, -12000))
         Next
-        Dim DX As Double = (IdSweep - ApexSweep) * 0.04 / 0.0125
+        Dim DX As Double = (IdSweep - ApexSweep) * 0.04 / 0.015625
         Dim Echo As Integer = CInt(Math.Sqrt(ApexSample * ApexSample + DX * DX))
         For I = -2 To 2
             If Echo + I >= 1 And Echo + I <= NSamples Then Buffer(Echo + I) = CShort(9000 * Math.Cos(I * Math.PI / 2))
@@ -43,13 +43,14 @@ Public Class DataManagerGridDetectionTests
         Return Buffer
     End Function
 
-    ''' <summary>Starts a recording and feeds every channel NSweeps wheel steps of one cell.</summary>
-    Private Shared Sub RecordSweeps(ByVal Dm As DataManager, ByVal NChannels As Integer, Optional ByVal Last As Integer = NSweeps)
+    ''' <summary>Feeds every channel NSweeps wheel steps of one cell; SilentChannel records zeros.</summary>
+    Private Shared Sub RecordSweeps(ByVal Dm As DataManager, ByVal NChannels As Integer, Optional ByVal SilentChannel As Integer = 0)
         Dim IdSweep, Ch As Integer
-        For IdSweep = 1 To Last
+        Dim Silent(NSamples) As Short
+        For IdSweep = 1 To NSweeps
             Dim Buffer As Short() = SyntheticSweep(IdSweep)
             For Ch = 1 To NChannels
-                Dm.AddSweep(Ch, 0, IdSweep * 1000, IdSweep * 20, Buffer)
+                Dm.AddSweep(Ch, 0, IdSweep * 1000, IdSweep * 20, If(Ch = SilentChannel, Silent, Buffer))
             Next
         Next
     End Sub
@@ -168,9 +169,7 @@ Public Class DataManagerGridDetectionTests
 
             Dm.EnableInternalPositioning(True)
             Dm.StartACQ()
-            RecordSweeps(Dm, 2)
-            Dm.EndACQ()
-            Dm.SelectSwath(1)
+            RecordSweeps(Dm, 2, SilentChannel:=2)
             Dim CampX, CampDepth As Integer
             Dim XMin, XCell, DepthMin, DepthCell As Single
             Dm.GetBscanInfo(1, 2, CampX, XMin, XCell, CampDepth, DepthMin, DepthCell)
@@ -184,13 +183,78 @@ Public Class DataManagerGridDetectionTests
             Dim X1 As Single = 1.0!, X2 As Single = 4.0!
             Dim Depth() As Single = Nothing
             Dim Single1() As Short = Nothing, Fused() As Short = Nothing
-            Dm.GetBscan(1, 2, X1, X2, 0, 1, CampX, CampDepth, Depth, Single1)
+            Dm.GetBscan(1, 1, X1, X2, 0, 1, CampX, CampDepth, Depth, Single1)
             X1 = 1.0! : X2 = 4.0!
-            Dm.GetBscan(1, 2, 2, X1, X2, 0, 1, CampX, CampDepth, Depth, Fused)
-            Assert.Equal(Single1(CampDepth * 10 + 5), Fused(CampDepth * 10 + 5))
+            Dm.GetBscan(1, 2, 1, X1, X2, 0, 1, CampX, CampDepth, Depth, Fused)
+            Dm.EndACQ()
+            Assert.Equal(Single1.Max(), Fused.Max())
         Finally
             Dm.SetProcessingParameter("MAX_DEPTH 2")
             Dm.SetFusionProfile(1, New Single() {0, 0}, New Single() {0, 0.5!})
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub HyperbolaOfASelectedPointAndItsTop()
+        Dim Zone As String = Nothing
+        Dim Dm As DataManager = NewManager(2, Zone)
+        Dm.EnableInternalPositioning(True)
+        Dm.StartACQ()
+        RecordSweeps(Dm, 2)
+        Dim ApexX As Single = (ApexSweep - 1) * 0.04!
+        Dm.SetPoint(1, ApexX, 0.5!)
+        Dim Camp As Integer
+        Dim DeltaX() As Single = Nothing, DeltaDepth() As Single = Nothing
+        Dm.GetHyperbole(100000000.0!, Camp, DeltaX, DeltaDepth)
+        Assert.True(Camp > 2)
+        Assert.True(DeltaDepth(2) > DeltaDepth(1))
+
+        Dim X As Single = ApexX + 0.12!
+        Dim Depth As Single = 0.6!
+        Dim PropVel As Single = 0
+        Dm.GetTopHyperbole(1, X, Depth, PropVel)
+        Dm.EndACQ()
+        ' The top is found near the apex, and the velocity estimated there is written back.
+        Assert.InRange(X, ApexX - 0.4!, ApexX + 0.4!)
+        Assert.InRange(PropVel, 70000000.0!, 180000000.0!)
+    End Sub
+
+    <Fact>
+    Public Sub AutomaticDetectionFindsTheTransversePipe()
+        Dim Zone As String = Nothing
+        Dim Dm As DataManager = NewManager(9, Zone)
+        Try
+            Dm.SetProcessingParameter("AUTOMATIC DETECTION ON")
+            Dm.SetProcessingParameter("MAX_DEPTH 1.6")
+            Dm.SetProcessingParameter("HH 600 DETECTION F 0.5 1 100 3")
+            Dm.EnableInternalPositioning(True)
+            Dm.StartACQ()
+            RecordSweeps(Dm, 9)
+            Dim T1 As Single = 0, T2 As Single = 100
+            Dim N As Integer = Dm.GetTargets(T1, T2)
+            Dim Id, Credits, NPoints As Integer
+            Dim Direction As String = Nothing
+            Dim IdChannel() As Integer = Nothing
+            Dim X() As Single = Nothing, Y() As Single = Nothing, Depth() As Single = Nothing, PropVel() As Single = Nothing
+            If N > 0 Then Dm.GetTargetOfIndex(1, Id, Direction, Credits, NPoints, IdChannel, X, Y, Depth, PropVel)
+            Dim CampX, CampY As Integer
+            Dim Bytes() As Byte = Nothing
+            Dm.AutomaticDetectionGetData("HH", 0.8!, CampX, CampY, Bytes)
+            Dim XMin As Single = 0, XMax As Single = 10
+            Dim CampDepth As Integer
+            Dim Depths() As Single = Nothing
+            Dim Layers() As Short = Nothing
+            Dm.GetBscan(1, 4, XMin, XMax, 0, 10, CampX, CampDepth, Depths, Layers)
+            Dm.EndACQ()
+            Assert.True(N > 0)
+            Assert.Equal("T", Direction)
+            Assert.True(NPoints > 0)
+            Assert.Contains(Bytes, Function(V) V <> 0)
+            ' Detection data (type 4) is produced along with the other processing steps.
+            Assert.Contains(Layers, Function(V) V <> 0)
+        Finally
+            Dm.SetProcessingParameter("AUTOMATIC DETECTION OFF")
+            Dm.SetProcessingParameter("MAX_DEPTH 2")
         End Try
     End Sub
 
