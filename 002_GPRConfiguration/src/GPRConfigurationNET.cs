@@ -1,4 +1,9 @@
+using System;
 using System.Collections.Generic;
+using System.Globalization;
+using System.Runtime.InteropServices;
+using System.Text;
+using System.Xml;
 
 namespace GPRConfiguration
 {
@@ -88,6 +93,11 @@ namespace GPRConfiguration
         internal SortedDictionary<uint, string> secondaryMap = new SortedDictionary<uint, string>();
         internal float width;
         internal float height;
+
+        public Antenna(int id)
+        {
+            this.id = (uint)id;
+        }
 
         /// <summary>
         /// Delegates to an int constructor with -1 while id is a uint field; that constructor
@@ -187,6 +197,11 @@ namespace GPRConfiguration
         internal bool vertical;
         internal string name;
         internal List<Channel> channels = new List<Channel>();
+
+        public Array(int id)
+        {
+            this.id = id;
+        }
 
         public Array() : this(-1)
         {
@@ -428,6 +443,12 @@ namespace GPRConfiguration
         internal bool secondOption;
         internal bool thirdOption;
         internal ushort setting;
+
+        public DAD(int id)
+        {
+            this.id = id;
+            type = -1;
+        }
 
         public DAD() : this(-1)
         {
@@ -867,6 +888,31 @@ namespace GPRConfiguration
         {
             return dads.Count != 0 & channels.Count != 0 & antennas.Count != 0;
         }
+
+        public void addDAD(DAD dad)
+        {
+            dads[(uint)dad.id] = dad;
+        }
+
+        public void addAntenna(Antenna antenna)
+        {
+            antennas[antenna.id] = antenna;
+        }
+
+        public void addChannel(Channel channel)
+        {
+            channels[(uint)channel.id] = channel;
+        }
+
+        public void setEncoder(Encoder encoder)
+        {
+            encoderData = encoder;
+        }
+
+        public void setGPS(GPS gps)
+        {
+            gpsData = gps;
+        }
     }
 
     /// <summary>
@@ -1043,6 +1089,95 @@ namespace GPRConfiguration
         private RadarConfigurationReader(RadarConfigurationReader other)
         {
         }
+
+        private static string m_lastError = "";
+
+        /// <summary>
+        /// Reads the system configuration XML at path into a GPR_System_Configuration and returns
+        /// a GCHandle to it as an int. A file that cannot be read gives an empty configuration
+        /// (no DADs) and lastError tells why; the handle is never 0.
+        /// </summary>
+        public static int readConfiguration(string path)
+        {
+            GPRConfigurationNET.GPR_System_Configuration config = new GPRConfigurationNET.GPR_System_Configuration();
+            m_lastError = "";
+            try
+            {
+                XmlDocument doc = new XmlDocument();
+                doc.Load(path);
+                XmlElement root = doc.DocumentElement;
+                if (root.Name != "GPR_System_Configuration")
+                    throw new XmlException(path + ": the root element is " + root.Name + ", not GPR_System_Configuration");
+                config.Name = root.GetAttribute("Name");
+                foreach (XmlElement e in root.SelectNodes("DAD"))
+                    config.AddDAD(number(e, "Delay_ns"), e.GetAttribute("IPAddress"), number(e, "TxPhase"), number(e, "RxPhase"),
+                                  (int)number(e, "HWStacking"), (int)number(e, "PRF"), (int)number(e, "ADF"), number(e, "SosHigh"));
+                foreach (XmlElement e in root.SelectNodes("Antenna"))
+                {
+                    config.AddAntenna(e.GetAttribute("Type"), (int)number(e, "IdDAD"), (byte)number(e, "mux_type"), number(e, "Orientation"),
+                                      number(e, "X"), number(e, "Y"), number(e, "Z"));
+                    GPRConfigurationNET.GPR_SYSTEM_Antenna antenna = (GPRConfigurationNET.GPR_SYSTEM_Antenna)config.Antennas[config.Antennas.Count - 1];
+                    foreach (XmlElement r in e.SelectNodes("TX|RX"))
+                    {
+                        GPRConfigurationNET.GPR_SYSTEM_RTX rtx = new GPRConfigurationNET.GPR_SYSTEM_RTX();
+                        rtx.Type = r.Name;
+                        rtx.Id = (int)number(r, "Id");
+                        rtx.Freq_MHz = (int)number(r, "Freq_MHz");
+                        rtx.Xa = number(r, "Xa");
+                        rtx.Ya = number(r, "Ya");
+                        rtx.Za = number(r, "Za");
+                        rtx.Alpha = number(r, "Alpha");
+                        (r.Name == "TX" ? antenna.MyTx : antenna.MyRx).Add(rtx);
+                    }
+                }
+                foreach (XmlElement e in root.SelectNodes("Channel"))
+                    config.AddChannel((int)number(e, "IdDAD"), (int)number(e, "IdAntennaTx"), (int)number(e, "IdTX"), (int)number(e, "IdAntennaRx"),
+                                      (int)number(e, "IdRX"), (int)number(e, "EncoderStack"), number(e, "XCell"), number(e, "Range_ns"), (int)number(e, "NSamples"));
+                XmlElement encoder = root["Encoder"];
+                if (encoder != null)
+                {
+                    config.Encoder.Bidirectional = number(encoder, "Bidirectional") != 0;
+                    config.Encoder.Clockwise = number(encoder, "Clockwise") != 0;
+                    config.Encoder.XStep = number(encoder, "XStep");
+                    config.Encoder.WheelStep = number(encoder, "WheelStep");
+                    config.Encoder.Xs = number(encoder, "Xs");
+                    config.Encoder.Ys = number(encoder, "Ys");
+                }
+                XmlElement gps = root["GPS"];
+                if (gps != null)
+                {
+                    config.GPS.Type = (int)number(gps, "Type");
+                    config.GPS.Xs = number(gps, "Xs");
+                    config.GPS.Ys = number(gps, "Ys");
+                    config.GPS.Zs = number(gps, "Zs");
+                }
+                config.SetGeometry();
+            }
+            catch (Exception ex)
+            {
+                config = new GPRConfigurationNET.GPR_System_Configuration();
+                m_lastError = ex.Message;
+            }
+            return GCHandle.ToIntPtr(GCHandle.Alloc(config)).ToInt32();
+        }
+
+        /// <summary>
+        /// The reason the last readConfiguration failed (empty after a good read), at most 511
+        /// characters.
+        /// </summary>
+        public static void lastError(StringBuilder buffer)
+        {
+            buffer.Length = 0;
+            buffer.Append(m_lastError.Length > 511 ? m_lastError.Substring(0, 511) : m_lastError);
+        }
+
+        private static float number(XmlElement e, string name)
+        {
+            float value;
+            if (!float.TryParse(e.GetAttribute(name), NumberStyles.Float, CultureInfo.InvariantCulture, out value))
+                throw new FormatException(e.Name + ": attribute " + name + " is missing or not a number");
+            return value;
+        }
     }
 
     public class RadarConfigurationWriter
@@ -1058,6 +1193,61 @@ namespace GPRConfiguration
 
     public partial class DOMWriter
     {
+        private XmlWriter m_writer;
+
+        public void open(string path)
+        {
+            m_writer = XmlWriter.Create(path, new XmlWriterSettings { Indent = true });
+        }
+
+        /// <summary>
+        /// Writes the node and everything under it, then closes the file opened by open.
+        /// </summary>
+        public void writeNode(Poco.XML.Node node)
+        {
+            writeTree(node);
+            m_writer.Close();
+        }
+
+        /// <summary>
+        /// An element is written with its attributes and children, a document as its children;
+        /// the other kinds go to their own write method.
+        /// </summary>
+        private void writeTree(Poco.XML.Node node)
+        {
+            switch (node.nodeType())
+            {
+                case Poco.XML.Node.ELEMENT_NODE:
+                    m_writer.WriteStartElement(node.nodeName());
+                    Poco.XML.NamedNodeMap attributes = node.attributes();
+                    for (int i = 0; i < attributes.length(); i++)
+                        m_writer.WriteAttributeString(attributes.item(i).nodeName(), attributes.item(i).getNodeValue());
+                    for (Poco.XML.Node child = node.firstChild(); child != null; child = child.nextSibling())
+                        writeTree(child);
+                    m_writer.WriteEndElement();
+                    break;
+                case Poco.XML.Node.DOCUMENT_NODE:
+                    for (Poco.XML.Node child = node.firstChild(); child != null; child = child.nextSibling())
+                        writeTree(child);
+                    break;
+                case Poco.XML.Node.TEXT_NODE:
+                    writeText((Poco.XML.Text)node);
+                    break;
+                case Poco.XML.Node.ENTITY_NODE:
+                    writeEntity((Poco.XML.Entity)node);
+                    break;
+                case Poco.XML.Node.CDATA_SECTION_NODE:
+                    writeCDATA((Poco.XML.CDATASection)node);
+                    break;
+                case Poco.XML.Node.PROCESSING_INSTRUCTION_NODE:
+                    writeProcessingInstruction((Poco.XML.ProcessingInstruction)node);
+                    break;
+                case Poco.XML.Node.COMMENT_NODE:
+                    writeComment((Poco.XML.Comment)node);
+                    break;
+            }
+        }
+
         public void writeText(Poco.XML.Text node)
         {
         }
