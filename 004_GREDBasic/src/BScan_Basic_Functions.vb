@@ -679,8 +679,8 @@ Public Class BScan_Basic_Functions
     Public Sub GetMarkersCode()
         Dim IdSweep, IdSample, Kad1 As Integer
 
-        ' MkrByte must already hold at least CampX entries; codes are written from index 1, one
-        ' per sweep.
+        ' Codes are written from index 1, one per sweep.
+        ReDim MkrByte(CampX)
         Call LoadMarkersFromDT(MkrByte(1), CampX)
         ' visualizzazione mkr
         For IdSweep = 1 To CampX
@@ -767,6 +767,7 @@ Public Class BScan_Basic_Functions
         IsOK = CampX > 8
         ' No trailing-zero trimming here: every sample is treated as valid.
         ValidCampY = CampY
+        CampAll = CampX * CampY
         Return IsOK
     End Function
 
@@ -810,6 +811,7 @@ Public Class BScan_Basic_Functions
 
         ' definisce i valori di default delle variabili
         IsFixedCode = False
+        InvertedDirection = False
 
         ' apre file di header
         If My.Computer.FileSystem.FileExists(FileHeader) Then
@@ -862,9 +864,9 @@ Public Class BScan_Basic_Functions
                     Input(FileNumber, YTx)
                     Input(FileNumber, AlphaTx)
                     Input(FileNumber, FreqTx)
-                    ' Frequencies below 1 are scaled by 1e6; 0.6 becomes 600000.
+                    ' Frequencies below 1 are read as GHz and turned to MHz; 0.6 becomes 600.
                     If FreqTx < 1.0! Then
-                        FreqTx = FreqTx * 1000000.0
+                        FreqTx = FreqTx * 1000.0
                     End If
 
                 ElseIf CoordOutLab = "<RX>" Then
@@ -874,7 +876,7 @@ Public Class BScan_Basic_Functions
                     Input(FileNumber, AlphaRx)
                     Input(FileNumber, FreqRx)
                     If FreqRx < 1.0! Then
-                        FreqRx = FreqRx * 1000000.0
+                        FreqRx = FreqRx * 1000.0
                     End If
                 ElseIf CoordOutLab = "<N_REC_DATA>" Then
                     Input(FileNumber, NRecData)
@@ -1230,18 +1232,15 @@ Public Class BScan_Basic_Functions
             If UCase(Mid(Ext, 1, 1)) = "V" Then
                 Call LoadFromHD3File(CampX0, CampY, Data0(0))
             Else
-                If InvertedDirection Then
-                    Temp = IdSWeepIn1
-                    IdEnd = IdSWeepIn2
-                    IdSWeepIn1 = CampX - IdEnd + 1
-                    IdSWeepIn2 = CampX - Temp + 1
-                End If
                 Call LoadDataDTFromZero(1, CampX0, Data0(1), Camp0)
             End If
 
             ' Number of whole sweeps to skip before the window. Example: XOffset 1.0, XOffset0 0
             ' and XCell 0.05 skip 20, so copying starts at sweep 21.
             IdSWeepIn1 = Math.Max(CInt((XOffset - XOffset0) / XCell), 0)
+            ' An inverted profile is stored last sweep first: the window is counted from the end,
+            ' and DataInversion below puts it in order.
+            If InvertedDirection Then IdSWeepIn1 = CampX0 - CampX - IdSWeepIn1
             KAD = 0
             KAD0 = IdSWeepIn1 * CampY
             ' The window is one contiguous run in Data0 because storage is sweep after sweep.
@@ -1587,8 +1586,8 @@ Public Class BScan_Basic_Functions
 
     ''' <summary>
     ''' Keeps the first line and every line whose sweep is 1, 1 + ReductionCoeff, 1 + 2 *
-    ''' ReductionCoeff and so on, with the sweep divided by ReductionCoeff and rounded by CInt.
-    ''' Example with 4: sweeps 1, 5 and 9 become 0, 1 and 2.
+    ''' ReductionCoeff and so on, renumbered as the reduced sweep that averages it.
+    ''' Example with 4: sweeps 1, 5 and 9 become 1, 2 and 3.
     ''' </summary>
     Private Sub WriteInfoFile(ByVal FileInfo As String, ByVal NewFileInfo As String, ByVal ReductionCoeff As Integer)
         Dim IdLineRead, IdLineWrite, [Type], FileNumber1 As Integer
@@ -1616,7 +1615,7 @@ Public Class BScan_Basic_Functions
             IdLineRead = CInt(Parsed(2)) ' IdSweep
 
             If (IdLineRead - 1) Mod ReductionCoeff = 0 Then
-                IdLineWrite = CInt(IdLineRead / ReductionCoeff)
+                IdLineWrite = (IdLineRead - 1) \ ReductionCoeff + 1
                 lineWrite = Parsed(1) & ";" & IdLineWrite
                 For [Type] = 3 To FileNumber1
                     lineWrite = lineWrite & ";" & Parsed([Type])
@@ -1630,8 +1629,8 @@ Public Class BScan_Basic_Functions
     End Sub
 
     ''' <summary>
-    ''' Every marker line is kept; only the sweep is divided by ReductionCoeff and rounded half to
-    ''' even. Example with 4: sweep 10 becomes 2 and sweep 14 becomes 4.
+    ''' Every marker line is kept; only the sweep is renumbered as the reduced sweep that averages
+    ''' it. Example with 4: sweep 10 becomes 3 and sweep 14 becomes 4.
     ''' </summary>
     Private Sub WriteMarkFile(ByVal FileInfo As String, ByVal NewFileInfo As String, ByVal ReductionCoeff As Integer)
         Dim IdLineRead, IdLineWrite, [Type], FileNumber1 As Integer
@@ -1658,7 +1657,7 @@ Public Class BScan_Basic_Functions
 
             IdLineRead = CInt(Parsed(2)) ' IdSweep
 
-            IdLineWrite = CInt(IdLineRead / ReductionCoeff)
+            IdLineWrite = (IdLineRead - 1) \ ReductionCoeff + 1
             lineWrite = Parsed(1) & ";" & IdLineWrite
             For [Type] = 3 To FileNumber1
                 lineWrite = lineWrite & ";" & Parsed([Type])
@@ -1836,11 +1835,14 @@ Public Class BScan_Basic_Functions
         End Select
 
         ' update collections
-        ProcessCommands.Add(ProcessType)
-        ' The command is appended even when its Case did nothing or was unknown. This keeps one
-        ' snapshot per recorded command, so ProcessCommands and MyDataStore grow together and
-        ' Process_Undo can remove one of each.
-        MyDataStore.Add(MyData)
+        ' The command is appended even when its Case did nothing or was unknown, but not when the
+        ' image-processing dialog was cancelled (IdProcess 1). This keeps one snapshot per
+        ' recorded command, so ProcessCommands and MyDataStore grow together and Process_Undo can
+        ' remove one of each.
+        If IdProcess = 0 Then
+            ProcessCommands.Add(ProcessType)
+            MyDataStore.Add(MyData)
+        End If
 
         Return IdProcess
 
@@ -2262,7 +2264,7 @@ Public Class BScan_Basic_Functions
 
             ' After undoing a start-time command, ValidCampY is cleared so it is recomputed from
             ' the restored data.
-            If Mid(ProcessCommands.Item(ProcessCommands.Count), 1, 4) = "SOIL" Then
+            If InStr(ProcessCommands.Item(ProcessCommands.Count), "SOIL_SAMPLE") > 0 Then
                 ValidCampY = 0
             End If
 
@@ -2504,7 +2506,7 @@ Public Class BScan_Basic_Functions
             If FormBscanActive And (IdSample Mod 20 = 0 Or IdSample = CampX) Then
                 FormBscan.SetProgressBar(IdSample, CampX)
             End If
-            NMean = IdSWeep + XStcStep
+            NMean = IdSWeep + XStcStep - 1
             NMean = Math.Min(NMean, CampX)
             NAvergage = 0
             For IdSample = IdSWeep To NMean
@@ -2742,18 +2744,18 @@ Public Class BScan_Basic_Functions
         HalfWindow = ProcessSettings.MigrationWnd ' Get the half-width window
 
         ' aumento la risoluzione 
-        HalfWindow = CInt(Math.Min(1.0 / DirSampling, 256.0))
+        HalfWindow = 2 * Math.Min(HalfWindow, 256)
         NewValue = (300000000.0! / PropVel_migr) ^ 2 ' velocita di propagazione dell'onda
-        ' HAntenna is set to 0 on the instance itself, not only for this call.
-        HAntenna = 0.0!
+        ' The antenna height set in the settings becomes the instance's own.
+        HAntenna = ProcessSettings.HAntenna
 
         Call SetMigrParameters(HAntenna, NewValue)
-        ' The mask half-width here is 1 / DirSampling capped at 256, replacing the setting read
-        ' above. Example: XCell 0.02 gives DirSampling 0.01 and a half-width of 100.
+        ' The mask runs in steps of DirSampling, half a sweep, so it holds twice the window.
+        ' Example: a window of 35 sweeps gives a mask half-width of 70.
         Call ComputeMask(HalfWindow, IndexYOffset, CampY, DBistatic, PropVel_migr, DirSampling, YCell, YTimeCell, XTx, YTx, XRx, YRx)
-        ' Aperture in sweeps each side. Example: XCell 0.02 gives 35, so up to 71 sweeps
-        ' contribute.
-        IdSampleY_ = Math.Min(CInt(0.7 / XCell), 256) 'taglio da 70 cm in poi
+        ' Aperture in sweeps each side, the settings' window. Example: 35 sweeps, so up to 71
+        ' sweeps contribute.
+        IdSampleY_ = HalfWindow \ 2
 
         For IdSWeepS = 1 To CampX
             If FormBscanActive And (IdSWeep Mod 20 = 0 Or IdSWeep = CampX) Then
@@ -2871,8 +2873,6 @@ Public Class BScan_Basic_Functions
                 Process_ImageProcessing = 0
                 o.Exe(CampX, CampY, Data)
                 ImgProcs.Add(o)
-            ElseIf ProcessCommands.Count > 0 Then
-                ProcessCommands.Remove(ProcessCommands.Count)
             End If
             f.Dispose()
         End If
@@ -2886,7 +2886,7 @@ Public Class BScan_Basic_Functions
     ' coordinate radar
     Public Sub Geo_RadarCoord(ByVal IdSWeep As Integer, ByVal IdSample As Integer, _
                               ByRef TCoord As Single, ByRef LCoord As Single, ByRef Delay_sec As Single)
-        If IdSWeep > 0 And IdSWeep < CampX And IdSample > 0 And IdSample < CampY Then
+        If IdSWeep > 0 And IdSWeep <= CampX And IdSample > 0 And IdSample <= CampY Then
             ' On a T profile the sweep position is the L coordinate and the line offset the T
             ' coordinate; otherwise the reverse. Outputs are left unchanged outside the checked
             ' range.

@@ -24,12 +24,13 @@ Class DataStore
 
         If Comments Is Nothing Then
             If FileSave = "" Then
-                ' The name is fixed by the first Save; later calls reuse it.
-                FileSave = Utility.ApplicationPath & "\temp\" & TimeOfDay & ".dat"
+                ' The name is fixed by the first Save; later calls reuse it. The Guid keeps snapshots
+                ' taken within the same second apart.
+                FileSave = Utility.ApplicationPath & "\temp\" & TimeOfDay & "_" & Guid.NewGuid().ToString("N") & ".dat"
             End If
         Else
             If FileSave = "" Then
-                FileSave = Utility.ApplicationPath & "\temp\" & TimeOfDay & "_" & Comments.Count & ".dat"
+                FileSave = Utility.ApplicationPath & "\temp\" & TimeOfDay & "_" & Comments.Count & "_" & Guid.NewGuid().ToString("N") & ".dat"
             End If
 
             'Comments
@@ -46,7 +47,7 @@ Class DataStore
             If Mid(FileSave, i, 1) = ":" Or Mid(FileSave, i, 1) = ";" Then Mid(FileSave, i, 1) = "_"
         Next i
 
-        My.Computer.FileSystem.WriteAllBytes(FileSave, DataBytes, True)
+        My.Computer.FileSystem.WriteAllBytes(FileSave, DataBytes, False)
 
         ReDim DataBytes(0)
         GC.Collect()

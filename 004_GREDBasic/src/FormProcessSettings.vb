@@ -263,7 +263,7 @@ Public Class FormProcessSettings
             ' Maps x linearly from XLeft..Width to 0..DepthMax. With Width 350 and XLeft 50, x =
             ' 200 gives 150 / 300 * 5 = 2.5.
             MyDepth = (e.X - XLeft) / (Me.PictureStcUD.Width() - XLeft) * DepthMax
-            Idx = CInt(MyDepth / MyBscan.YCell)
+            Idx = CInt(MyDepth / MyBscan.YCell + 1)
             'remove the points at or to the right of the new x position
             For i = MyStcUDPoints.Count() To 1 Step -1
                 If (MyStcUDPoints.Item(i).Xp >= e.X) Then

@@ -128,6 +128,7 @@ Public Class Hyperbole
 
             If Treshhold >= 3 Then
                 Dim PropVel As Single = ExtimatePropVel(BScan, Center.IdSWeep, Center.IdSample, MyAnalysis)
+                Center.PropVel = PropVel
                 MyAnalysis.AddComment("Extimated PropVel (cm/ns): " & LimitedText(4, PropVel * 0.0000001))
                 Application.DoEvents()
             End If

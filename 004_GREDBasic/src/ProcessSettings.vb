@@ -71,7 +71,7 @@ Public Class ProcessSettings
             Input(FileNumber, PointArr(Index).Depth)
             Input(FileNumber, PointArr(Index).Value)
             PointArr(Index).IdSample = CInt(PointArr(Index).Depth / YCell + 1)
-            PointArr(Index).Depth = BpF
+            PointArr(Index).Depth = (PointArr(Index).IdSample - 1) * YCell
             StcUDPoints.Add(PointArr(Index))
         Next Index
     End Sub
