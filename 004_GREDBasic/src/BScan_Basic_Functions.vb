@@ -1197,7 +1197,6 @@ Public Class BScan_Basic_Functions
         Dim Power() As Single
 
 
-        Call ChDrive(ApplicationPath)
         ChDir(ApplicationPath)
 
         Call SetName(FileSection, Len(FileSection))
