@@ -724,7 +724,7 @@ Public Class DXISwath
                 ' start.
                 XOff = TrajectoryManager.XOffset + (IdSweep1(IdStep) - 1) * SystemConfig.Channels.Item(0).XCell * Ofs_Dir
 
-                MyDataManager.GetBscan(1, DataType, X01, X02, YTimeCell, YTimeOffset, XCampX, NSample, Values, TimeStamp, MyChannels(1).Encoder, MyChannels(1).ClockCounter, JBuffer)
+                MyDataManager.GetBscan(1, DataType, X01, X02, YTimeOffset, YTimeOffset + NSample * YTimeCell, XCampX, NSample, Values, TimeStamp, MyChannels(1).Encoder, MyChannels(1).ClockCounter, JBuffer)
 
 
                 For IdChannel = SystemConfig.Channels.Count To 1 Step -1
@@ -732,7 +732,7 @@ Public Class DXISwath
                     X01 = (IdSweep1(IdStep) - 1) * SystemConfig.Channels.Item(IdChannel - 1).Xcell + SystemConfig.Channels.Item(IdChannel - 1).Xs
                     X02 = (IdSweep2(IdStep) - 1) * SystemConfig.Channels.Item(IdChannel - 1).Xcell + SystemConfig.Channels.Item(IdChannel - 1).Xs
 
-                    MyDataManager.GetBscan(IdChannel, DataType, X01, X02, YTimeCell, YTimeOffset, XCampX, NSample, ValueC, TimeStamp, MyChannels(IdChannel).Encoder, MyChannels(IdChannel).ClockCounter, JBuffer)
+                    MyDataManager.GetBscan(IdChannel, DataType, X01, X02, YTimeOffset, YTimeOffset + NSample * YTimeCell, XCampX, NSample, ValueC, TimeStamp, MyChannels(IdChannel).Encoder, MyChannels(IdChannel).ClockCounter, JBuffer)
 
                     ' A channel with no traces in range is skipped without abandoning the swath.
                     If XCampX > 0 Then
@@ -856,7 +856,7 @@ Public Class DXISwath
 
                 IdChannel = SystemConfig.Channels.Count
 
-                MyDataManager.GetBscan(IdChannel, DataType, X01, X02, YTimeCell, YTimeOffset, CampX2, CampY, ValueC, TimeStamp, MyChannels(IdChannel).Encoder, MyChannels(IdChannel).ClockCounter, JBuffer)
+                MyDataManager.GetBscan(IdChannel, DataType, X01, X02, YTimeOffset, YTimeOffset + NSample * YTimeCell, CampY, CampX2, ValueC, TimeStamp, MyChannels(IdChannel).Encoder, MyChannels(IdChannel).ClockCounter, JBuffer)
 
                 IdChannel = SystemConfig.Channels.Count
 
@@ -866,7 +866,7 @@ Public Class DXISwath
                     X02 = XMaxArray(IdStep)
 
                     Xs = X02 - SystemConfig.Channels.Item(IdChannel - 1).Xcell / 2
-                    MyDataManager.GetBscan(IdChannel, DataType, X01, Xs, YTimeCell, YTimeOffset, CampX2, CampY, Values, TimeStamp, MyChannels(IdChannel).Encoder, MyChannels(IdChannel).ClockCounter, JBuffer)
+                    MyDataManager.GetBscan(IdChannel, DataType, X01, Xs, YTimeOffset, YTimeOffset + NSample * YTimeCell, CampY, CampX2, Values, TimeStamp, MyChannels(IdChannel).Encoder, MyChannels(IdChannel).ClockCounter, JBuffer)
 
 
                     If (CampY > 10) And ok Then
@@ -1334,7 +1334,7 @@ Public Class DXISwath
         i0 = 1
         XMin(1) = X1(1)
         For i = 1 To NStep - 1
-            MyDataManager.GetBscan(1, 1, X1(i), X2(i), 0, 4, NTraceShift0, NTraceShift, TimeA, TimeStampA, MyChannels(1).Encoder, MyChannels(1).ClockCounter, JBuffer)
+            MyDataManager.GetBscan(1, 1, X1(i), X2(i), 0, 4, NTraceShift, NTraceShift0, TimeA, TimeStampA, MyChannels(1).Encoder, MyChannels(1).ClockCounter, JBuffer)
             For ii = 1 To NTraceShift
                 TimeStampA(ii) = TimeStampA(ii) - TrajectoryManager.ReferenceRadarTimeStamp
             Next

@@ -364,7 +364,7 @@ Friend Class TrajectoryManager
                 ' GetSweep returns the next record index. A negative value ends the file.
                 While (IdxSweep >= 0)
 
-                    IdxSweep = DxiAux.GetSweep(IdxSweep, NomeChannel, FirstScan, SerialNumber, Index, 0, buffer)
+                    IdxSweep = DxiAux.GetSweep(IdxSweep, NomeChannel, FirstScan, Index, SerialNumber, 0, buffer)
 
                     If Index = 1 Then
                         ' One marker every 100 counted sweeps, at counts 0, 100, 200 and so on.
