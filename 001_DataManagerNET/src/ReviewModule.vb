@@ -548,7 +548,7 @@ Module ReviewModule
             End If
             IdSweepFirst = CS_Idsweep1(IdMarker1)
             CampX = CS_Idsweep2(IdMarker2 - 1) - IdSweepFirst + 1
-            CampX = Math.Min(CampX, CS.CampX)
+            CampX = Math.Min(CampX, CS.CampX - IdSweepFirst + 1)
             ' ChannelsArray is 0-based while IdArray is 1-based.
             CampY = MySystemConfig.ChannelsArray(IdArray - 1).Channels.count
             ReDim J2buffer(CampY * CampX)
@@ -562,7 +562,7 @@ Module ReviewModule
                         ' output groups each channel's CampX sweeps together. With CS.CampX 100
                         ' and CS.CampY 8, plane 3, sweep 2, channel 1 reads index 1600 + 8 + 1 =
                         ' 1609.
-                        j2 = (IdSweep1 - 1) * CampY + j + NSamp
+                        j2 = (IdSweepFirst + IdSweep1 - 2) * CampY + j + NSamp
                         ' The output holds the maximum over the selected depth planes for each
                         ' channel and sweep. J2buffer starts at zero, so a cell whose values are
                         ' all negative stays 0.
@@ -660,7 +660,7 @@ Module ReviewModule
         If Array Is Nothing Then
             Exit Sub
         End If
-        PathOut = Path + "\" + "swath_" + Mid(CStr(10000 + IdSwath), 2)
+        PathOut = Path + "\" + "Swath_" + Mid(CStr(10000 + IdSwath), 2)
         ReDim IdCScan(512)
         ReDim J2Buffer(0)
         My.Computer.FileSystem.CreateDirectory(PathOut)
@@ -709,7 +709,15 @@ Module ReviewModule
                 Y1 = 0
                 Y2 = (NCScan - 1) * CampYOut
                 DXIin.WriteHeaderCScan(Path1, CampX, NChannels, NCScan, YCell, Res, CampYOut, TimeStamp)
+                For i = 1 To FilesScan.Count
+                    If FilesScan(i).IdSwath = IdSwath And FilesScan(i).DataType = 4 Then
+                        DXIin.ReadHeader(FilesScan(i).Filename)
+                        DXIin.Load(FilesScan(i).Filename)
+                        DXIin.GetCScan(Array, X1, X2, 0, 0, 25, CampX, J2Buffer)
+                    End If
+                Next i
                 DXIin.WriteFileCScan(Path1, CampX, NChannels, 25, J2Buffer)
+                ReDim J2Buffer(CampX * NChannels)
             End If
             ' Plane i covers depths [(i-1)·step, i·step), and every scan file is applied before
             ' the plane is written.
