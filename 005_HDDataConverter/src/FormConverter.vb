@@ -183,7 +183,7 @@ Public Class FormConverter
         ApplyPos = CheckBox3.Checked
 
         ' With no .Pos file the user must accept zero positions. Answering No ends the process.
-        If My.Computer.FileSystem.GetFiles(MissionPath, FileIO.SearchOption.SearchTopLevelOnly, "*.Pos").Count = 0 Then
+        If My.Computer.FileSystem.GetFiles(MissionPath, FileIO.SearchOption.SearchTopLevelOnly, "*.pos").Count = 0 Then
             If MsgBox(Language.Keys(442), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                 assume_zero_pos = True
             Else

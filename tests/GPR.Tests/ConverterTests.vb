@@ -99,8 +99,10 @@ Public Class ConverterTests
         Assert.Equal(128, Section.CampY)
         Assert.Equal(0.04!, Section.XCell, 5)
         Assert.Equal(Config.Channels(1).YTimeCell, Section.YTimeCell, 12)
-        Assert.Equal(Config.Channels(1).MyRx.Ys, Section.XRx, 5)
-        Assert.Equal(Config.Channels(1).MyTX.Ys, Section.XTx, 5)
+        ' 005 hands the writer (Ys, Xs) pairs, the order 004 reads them back as (X, Y).
+        Assert.Equal(Config.Channels(1).MyRx.Xs, Section.XRx, 5)
+        Assert.Equal(Config.Channels(1).MyRx.Ys, Section.YRx, 5)
+        Assert.Equal(Config.Channels(1).MyTX.Ys, Section.YTx, 5)
         For Trace As Integer = 1 To NTraces
             Assert.Equal(SampleValue(2, Trace, Reflector) * 10.0! / 32768.0!, Section.Data((Trace - 1) * 128 + Reflector), 4)
             Assert.Equal(0.0!, Section.Data((Trace - 1) * 128 + Reflector + 1))

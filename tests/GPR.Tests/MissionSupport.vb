@@ -120,12 +120,12 @@ Public Module MissionSupport
     ''' message is pumped. Returns the number of message boxes shown.
     ''' </summary>
     Public Function Convert(Optional ByVal Setup As Action(Of HD_DataConverter.FormConverter) = Nothing) As Integer
-        Dim Boxes As Integer = 0
+        Dim Boxes As New List(Of Form)
         Dim Answer As New Timer With {.Interval = 50}
         AddHandler Answer.Tick, Sub()
                                     For Each F As Form In Application.OpenForms
-                                        If F.GetType().Name = "MessageBoxForm" Then
-                                            Boxes += 1
+                                        If F.GetType().Name = "MessageBoxForm" AndAlso Not Boxes.Contains(F) Then
+                                            Boxes.Add(F)
                                             F.DialogResult = DialogResult.Yes
                                             Exit For
                                         End If
@@ -143,7 +143,7 @@ Public Module MissionSupport
             Answer.Dispose()
             Converter.Dispose()
         End Try
-        Return Boxes
+        Return Boxes.Count
     End Function
 
 End Module
