@@ -3022,7 +3022,7 @@ Public Class BScan_Basic_Functions
         ' Number of points to be written, one every meter
         NMeters = CInt(1.0 / XCell)
         n = 2
-        For I = 2 To NMarker - 1 Step NMeters
+        For I = 2 To Geographical.NMarkers - 1 Step NMeters
             n += 1
         Next
         PrintLine(FileNumber, "<BSCAN>")
@@ -3035,17 +3035,17 @@ Public Class BScan_Basic_Functions
         ' Geographic coordinates are relative, so the UTM origin is added to each.
         XE = Geographical.X(1) + X0_UTM
         YE = Geographical.Y(1) + Y0_UTM
-        ZE = Geographical.Z(1) + Z0_UTM
+        ZE = Geographical.Alt(1) + Z0_UTM
         WriteLine(FileNumber, XE, YE, ZE)
-        For I = 2 To NMarker - 1 Step NMeters
+        For I = 2 To Geographical.NMarkers - 1 Step NMeters
             XE = Geographical.X(I) + X0_UTM
             YE = Geographical.Y(I) + Y0_UTM
-            ZE = Geographical.Z(I) + Z0_UTM
+            ZE = Geographical.Alt(I) + Z0_UTM
             WriteLine(FileNumber, XE, YE, ZE)
         Next
-        XE = Geographical.X(NMarker) + X0_UTM
-        YE = Geographical.Y(NMarker) + Y0_UTM
-        ZE = Geographical.Z(NMarker) + Z0_UTM
+        XE = Geographical.X(Geographical.NMarkers) + X0_UTM
+        YE = Geographical.Y(Geographical.NMarkers) + Y0_UTM
+        ZE = Geographical.Alt(Geographical.NMarkers) + Z0_UTM
         WriteLine(FileNumber, XE, YE, ZE)
     End Sub
 

@@ -38,6 +38,7 @@ Public Class Geographic_Info
 
         ApplicationPath = Application_Path
         Camp = CampX
+        NMarkers = Camp
         ' Arrays are used from index 1 to Camp; index 0 is never filled.
         ReDim X(Camp)
         ReDim Y(Camp)

@@ -274,7 +274,7 @@ Public Class GpsManager
     ''' <summary>
     ''' Pairs the i-th sweep index from the section file with the i-th fix, in order, and ignores
     ''' any surplus on either side. Timestamps come from TimeStampEachSweep, which
-    ''' GetGPSMarkers_FromFileTxt fills.
+    ''' GetGPSMarkers_FromFileTxt fills; without an Info file they stay 0.
     ''' </summary>
     Private Function GetGPSMarkers_FromFileDT() As Boolean
         Dim i As Integer
@@ -301,7 +301,7 @@ Public Class GpsManager
                 p.Altitude = GPSPoints(i).Altitude
                 p.HemisphereUtm = GPSPoints(i).HemisphereUtm
                 p.ZoneUtm = GPSPoints(i).ZoneUtm
-                p.TimeStamp = TimeStampEachSweep(p.Idsweep)
+                If TimeStampEachSweep IsNot Nothing Then p.TimeStamp = TimeStampEachSweep(p.Idsweep)
                 p.Code = 0
                 Markers.Add(p)
             End If
@@ -310,15 +310,16 @@ Public Class GpsManager
     End Function
 
     ''' <summary>
-    ''' The info file name is built from the section path. Drop its last 11 characters, add "info",
-    ''' then the four characters starting 6 from the end, then ".txt". A path ending "abcdefghijk"
-    ''' becomes one ending "infoefgh.txt".
+    ''' The info file name is built from the section path, counted as if the extension had two
+    ''' characters. Drop its last 11 characters, add "info", then the four characters starting 6
+    ''' from the end, then ".txt". A path ending "abcdefgh.DT" or "abcdefgh.V01" becomes one ending
+    ''' "infoefgh.txt".
     ''' </summary>
     Private Function GetGPSMarkers_FromFileTxt() As Boolean
         Dim FileHand, SweEy, Flagstrength, RawData As Integer
         Dim FileName, Riga As String
         Dim strings() As String = New String(0) {}
-        Dim Index As Integer = Len(MyBscan.FileSection)
+        Dim Index As Integer = InStrRev(MyBscan.FileSection, ".") + 2
         FileName = Mid(MyBscan.FileSection, 1, Index - 11) + "info" + Mid(MyBscan.FileSection, Index - 6, 4) + ".txt"
         GetGPSMarkers_FromFileTxt = False
 

@@ -137,11 +137,14 @@ Public Class RTProcess
         SW0 = 1
         For IndxMarker = 1 To NumMarkers
             ActiveSweeps = SweepsMarkers(IndxMarker) - SW0 + 1
-            ComputePatRef.Exe(SweepsMarkers(IndxMarker), CampY, YTimeCell, YCell, Angle, Data, Num_Sectors, CircleMat)
+            Dim AngVet(ActiveSweeps) As Single, ComMat(ActiveSweeps * CampY) As Single
+            System.Array.Copy(Angle, SW0, AngVet, 1, ActiveSweeps)
+            System.Array.Copy(Data, (SW0 - 1) * CampY + 1, ComMat, 1, ActiveSweeps * CampY)
+            ComputePatRef.Exe(ActiveSweeps, CampY, YTimeCell, YCell, AngVet, ComMat, Num_Sectors, CircleMat)
             For Indx = SW0 To SweepsMarkers(IndxMarker)
-                talfa = Math.Min(CInt(Angle(IndxMarker) / Angle_step), Num_Sectors)
+                talfa = Math.Min(CInt(Angle(Indx) / Angle_step), Num_Sectors)
                 talfa = (Math.Max(talfa, 1) - 1) * CampY
-                i_data = (IndxMarker - 1) * CampY
+                i_data = (Indx - 1) * CampY
                 For i1 = 1 To CampY
                     Data(i_data + i1) = CircleMat(talfa + i1)
                 Next

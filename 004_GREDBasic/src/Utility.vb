@@ -148,7 +148,7 @@ Public Function ConvAltitudeToNewSTND(ByVal NDecimal As Integer, ByVal Value As 
         Dim Aux As Double
 
         Aux = Value * ConvXToNewStd
-        ConvAltitudeToNewSTND = ConvXToNewSTND(NDecimal, Aux)
+        ConvAltitudeToNewSTND = ConvXToNewSTND(NDecimal, Value)
 End Function
 
 Public Function ConvLatitudeToNewSTND(ByVal Value As Double) As String
