@@ -70,8 +70,8 @@ Public Class GpsManager
         GetGPSMarkers_FromFileGPS = False
         GPSPoints = New Microsoft.VisualBasic.Collection
         GPSPoints.Clear()
-        FileTS = MyBscan.Directory & "\Total_station.txt"
-        ' A Total_station.txt in the survey directory switches every line to total-station
+        FileTS = MyBscan.Directory & "\total_station.txt"
+        ' A total_station.txt (as the conversion writes it) in the survey directory switches every line to total-station
         ' decoding.
         bTotalsTation = My.Computer.FileSystem.FileExists(FileTS)
 
@@ -311,16 +311,16 @@ Public Class GpsManager
 
     ''' <summary>
     ''' The info file name is built from the section path, counted as if the extension had two
-    ''' characters. Drop its last 11 characters, add "info", then the four characters starting 6
+    ''' characters. Drop its last 11 characters, add "Info", then the four characters starting 6
     ''' from the end, then ".txt". A path ending "abcdefgh.DT" or "abcdefgh.V01" becomes one ending
-    ''' "infoefgh.txt".
+    ''' "Infoefgh.txt".
     ''' </summary>
     Private Function GetGPSMarkers_FromFileTxt() As Boolean
         Dim FileHand, SweEy, Flagstrength, RawData As Integer
         Dim FileName, Riga As String
         Dim strings() As String = New String(0) {}
         Dim Index As Integer = InStrRev(MyBscan.FileSection, ".") + 2
-        FileName = Mid(MyBscan.FileSection, 1, Index - 11) + "info" + Mid(MyBscan.FileSection, Index - 6, 4) + ".txt"
+        FileName = Mid(MyBscan.FileSection, 1, Index - 11) + "Info" + Mid(MyBscan.FileSection, Index - 6, 4) + ".txt"
         GetGPSMarkers_FromFileTxt = False
 
         Markers = New Microsoft.VisualBasic.Collection
