@@ -71,8 +71,8 @@ Public Class GpsManager
         GPSPoints = New Microsoft.VisualBasic.Collection
         GPSPoints.Clear()
         FileTS = MyBscan.Directory & "\total_station.txt"
-        ' A total_station.txt (as the conversion writes it) in the survey directory switches every line to total-station
-        ' decoding.
+        ' A total_station.txt (spelled as the conversion writes it) in the survey directory
+        ' switches every line to total-station decoding.
         bTotalsTation = My.Computer.FileSystem.FileExists(FileTS)
 
         TimePrec = "0"
