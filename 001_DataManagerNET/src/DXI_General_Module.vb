@@ -99,10 +99,10 @@ Friend Module DXI_General_Module
 
     ' Mid(1000000 + Index, 2) gives a six-digit zero-padded number, so Index 7 becomes "000007".
     ' The loop takes the first free number, so existing scan files are never overwritten.
-    FileScan = MyVar.ZonePath & "\" & MyType & Mid(1000000 + Index, 2) & ".scan"
+    FileScan = MyVar.ZonePath & "\" & MyType & Mid(1000000 + Index, 2) & ".Scan"
     While My.Computer.FileSystem.FileExists(FileScan)
       Index += 1
-      FileScan = MyVar.ZonePath & "\" & MyType & Mid(1000000 + Index, 2) & ".scan"
+      FileScan = MyVar.ZonePath & "\" & MyType & Mid(1000000 + Index, 2) & ".Scan"
     End While
 
     '******
@@ -170,7 +170,7 @@ Friend Module DXI_General_Module
     Index = 281
     'for each active channel
     For J = 1 To nChannels
-      If nSamplers(J) > 0 Then
+      If Channels(J).NSamples > 0 Then
         Buffer = System.Text.Encoding.Default.GetBytes("CH")  'ID CH
         DataBytes(Index + 1) = Buffer(0)
         DataBytes(Index + 2) = Buffer(1)
@@ -181,7 +181,7 @@ Friend Module DXI_General_Module
         If MyDataType = 4 Then
           Buffer = BitConverter.GetBytes(MyVar.NumLayersForDetection(J))
         Else
-          Buffer = BitConverter.GetBytes(nSamplers(J))
+          Buffer = BitConverter.GetBytes(Channels(J).NSamples)
         End If
         DataBytes(Index + 5) = Buffer(0)
         DataBytes(Index + 6) = Buffer(1)
@@ -210,7 +210,7 @@ Friend Module DXI_General_Module
 
       'Step name
       For i = 1 To 128
-        If i < Len(ProcessingSteps.Item(J)) Then
+        If i <= Len(ProcessingSteps.Item(J)) Then
           Step_ = Mid(ProcessingSteps.Item(J), i, 1)
           Buffer = System.Text.Encoding.Default.GetBytes(Step_)
           DataBytes(Index + i) = Buffer(0)
