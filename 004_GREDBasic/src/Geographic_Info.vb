@@ -232,9 +232,7 @@ Public Class Geographic_Info
         ' Stored positions are relative to the .gec reference point.
         X_UTM = Me.X(IdSweep) + X0_UTM
         Y_UTM = Me.Y(IdSweep) + Y0_UTM
-        ' This changes the process's current drive and directory, not only for this call.
-        ChDrive(ApplicationPath)
-
+        ' This changes the process's current directory, not only for this call.
         ChDir(ApplicationPath)
 
 
@@ -260,8 +258,6 @@ Public Class Geographic_Info
 
         X_UTM = Me.X(IdSweep) + X0_UTM
         Y_UTM = Me.Y(IdSweep) + Y0_UTM
-        ChDrive(ApplicationPath)
-
         ChDir(ApplicationPath)
         GeoConv_UTM_To_Geodetic_Deg(ZoneUTm, Hemisphere, X_UTM, Y_UTM, Latitude, Longitude)
 

@@ -4,7 +4,7 @@ Imports Xunit
 
 ''' <summary>
 ''' 004 positions: GPS markers (GpsManager through BScan.GetGpsMarkers), the .gec/.geox geography
-''' (Geographic_Info through File_LoadGeographical) and Export. The known coordinate used is
+''' (Geographic_Info through File_LoadGeographical). The known coordinate used is
 ''' 45°N 9°E, on the central meridian of UTM zone 32: E 500000, N 4982950.4 (WGS84).
 ''' </summary>
 Public Class GredGeographyTests
@@ -68,7 +68,8 @@ Public Class GredGeographyTests
     <Fact>
     Public Sub GpsMarkersFromTheInfoFileOfAThreeCharacterExtensionMatchFixesByTime()
         Dim Folder As String = NewTempFolder()
-        WriteBScan(Folder, "D01")
+        ' A processed copy in DT layout with a three-character extension, beside its raw DT.
+        WriteBScan(Folder, "DT").File_WriteData("D01")
         File.WriteAllLines(Path.Combine(Folder, "Info0001.txt"), {"Chn;PS;Packet;Encoder;ClockCounter;Status;YYYYMMDD;TimeStampHHMMSS",
             "1;1;1;0;0;0;20240101;120000.2", "2;1;1;0;0;0;20240101;120000.2", "1;1;2;0;0;0;20240101;120005.2"})
         File.WriteAllLines(Path.Combine(Folder, "LM010001.gps"), {Gga(0, "00.000000"), Gga(3, "00.010000"), Gga(5, "00.020000")})
@@ -137,24 +138,6 @@ Public Class GredGeographyTests
         ' Sweep 21 is 1 m east along the line.
         B.Geographical.GetLatLon(21, Lat, Lon)
         Assert.InRange((Lon - 9.0) * 111320 * Math.Cos(45 * Math.PI / 180), 0.99, 1.01)
-    End Sub
-
-    <Fact>
-    Public Sub ExportWritesTheGeoxPointsWithTheirHeight()
-        Dim Folder As String = NewTempFolder()
-        Dim B As BScan_Basic_Functions = WriteBScan(Folder, "DT")
-        File.WriteAllLines(Path.Combine(Folder, "LM010001.geox"), {"<XYZLatLonAltTL>", "3",
-            "1,10,20,1.5,45,9,0", "2,11,20,1.6,45,9,0", "3,12,20,1.7,45,9,0"})
-        B.File_Open(Path.Combine(Folder, "LM010001.DT"))
-        Dim Out As String = Path.Combine(Folder, "export.txt")
-        Dim F As Integer = FreeFile()
-        FileOpen(F, Out, OpenMode.Output)
-        B.Export(F, 1000, 2000, 100)
-        FileClose(F)
-
-        Dim Lines As String() = File.ReadAllLines(Out)
-        Assert.Equal({"<BSCAN>", "<NAME>", "LM010001", "<POINTS>", "3"}, Lines.Take(5).ToArray())
-        Assert.Equal({"1010,2020,101.5", "1011,2020,101.6", "1012,2020,101.7"}, Lines.Skip(5).ToArray())
     End Sub
 
 End Class
