@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Windows.Forms
 Imports System.Text
 Imports Xunit
 Imports HD_DataConverter
@@ -41,6 +42,47 @@ Public Class ConverterTests
             Assert.Equal("LOAD TEST", Config.Name)
             Assert.Equal(2, Config.Channels.Count)
             Assert.Equal(128, Config.Channels(1).NSamples)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' While one of the program's file or folder dialogs is open, sets what the user picks and closes it.
+    ''' </summary>
+    Private Shared Sub Pick(ByVal Converter As FormConverter, ByVal Act As Action)
+        Dim Timer As New Timer With {.Interval = 50}
+        AddHandler Timer.Tick, Sub()
+                                   For Each F As Form In Application.OpenForms
+                                       If F IsNot Converter AndAlso F.Visible Then
+                                           Timer.Stop()
+                                           Act()
+                                           F.DialogResult = DialogResult.Cancel
+                                           Exit For
+                                       End If
+                                   Next
+                               End Sub
+        Timer.Start()
+    End Sub
+
+    <Fact>
+    Public Sub ChoosesAnotherConfigurationAndOutputFolder()
+        Dim Other As String = NewTempFolder()
+        WriteConfigurationXml(Path.Combine(Other, "Other.XML"), "OTHER SYSTEM")
+        Environment.SetEnvironmentVariable("GRED_3D_STREAM", NewTempFolder())
+        Using Converter As New FormConverter
+            Converter.Show()
+            Assert.False(Converter.CommandConvert.Enabled)
+            Pick(Converter, Sub() Converter.OpenFileDialog1.FileName = Path.Combine(Other, "Other.XML"))
+            Converter.CommandOpenXML.PerformClick()
+            Assert.Equal("Other.XML", Converter.LabelXML.Text)
+            Assert.Equal(Other, Converter.LabelInput.Text)
+            Assert.Equal(Other & Path.DirectorySeparatorChar & "GRED_HD", Converter.LabelPathOutput.Text)
+            Assert.True(Converter.CommandConvert.Enabled)
+
+            Dim Output As String = Path.Combine(Other, "Out")
+            Pick(Converter, Sub() Converter.FolderBrowserDialog1.SelectedPath = Output)
+            Converter.CommandSelectFolder.PerformClick()
+            Assert.Equal(Output, Converter.LabelPathOutput.Text)
+            Assert.True(Directory.Exists(Output))
         End Using
     End Sub
 
