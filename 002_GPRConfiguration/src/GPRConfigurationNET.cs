@@ -1250,6 +1250,7 @@ namespace GPRConfiguration
 
         public void writeText(Poco.XML.Text node)
         {
+            m_writer.WriteString(node.getNodeValue());
         }
 
         public void writeEntity(Poco.XML.Entity node)
@@ -1258,14 +1259,17 @@ namespace GPRConfiguration
 
         public void writeCDATA(Poco.XML.CDATASection node)
         {
+            m_writer.WriteCData(node.getNodeValue());
         }
 
         public void writeProcessingInstruction(Poco.XML.ProcessingInstruction node)
         {
+            m_writer.WriteProcessingInstruction(node.nodeName(), node.getNodeValue());
         }
 
         public void writeComment(Poco.XML.Comment node)
         {
+            m_writer.WriteComment(node.getNodeValue());
         }
 
         /// <summary>

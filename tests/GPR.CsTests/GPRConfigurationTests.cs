@@ -49,7 +49,8 @@ namespace GPR.CsTests
         public void DOMWriterWritesTheDocumentToAFile()
         {
             var doc = new XmlDocument();
-            doc.LoadXml("<GPR_System_Configuration Name=\"A\"><DAD IPAddress=\"10.0.0.1\" PRF=\"400\"/><Channel/></GPR_System_Configuration>");
+            doc.LoadXml("<GPR_System_Configuration Name=\"A\"><DAD IPAddress=\"127.0.0.1\" PRF=\"400\"/><Channel/>" +
+                        "<!--note--><Text>a &amp; b</Text><Data><![CDATA[<x>]]></Data><?step one?></GPR_System_Configuration>");
             string path = Path.GetTempFileName();
 
             new DOMWriter().write(path, Poco.XML.Node.of(doc));
@@ -57,8 +58,12 @@ namespace GPR.CsTests
             var back = new XmlDocument();
             back.Load(path);
             Assert.Equal("A", back.DocumentElement.GetAttribute("Name"));
-            Assert.Equal("10.0.0.1", ((XmlElement)back.DocumentElement.FirstChild).GetAttribute("IPAddress"));
-            Assert.Equal(2, back.DocumentElement.ChildNodes.Count);
+            Assert.Equal("127.0.0.1", ((XmlElement)back.DocumentElement.FirstChild).GetAttribute("IPAddress"));
+            Assert.Equal(6, back.DocumentElement.ChildNodes.Count);
+            Assert.Equal("note", back.DocumentElement.ChildNodes[2].Value);
+            Assert.Equal("a & b", back.DocumentElement["Text"].InnerText);
+            Assert.Equal("<x>", back.DocumentElement["Data"].FirstChild.Value);
+            Assert.Equal("one", back.DocumentElement.ChildNodes[5].Value);
         }
 
         private static GPR_System_Configuration Read(string path, out string error)
