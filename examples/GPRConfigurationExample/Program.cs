@@ -31,7 +31,7 @@ namespace GPRConfigurationExample
             root.SetAttribute("Name", "EXAMPLE");
             doc.AppendChild(root);
             XmlElement dad = doc.CreateElement("DAD");
-            foreach (string a in new[] { "IPAddress=192.168.200.200", "Delay_ns=0", "TxPhase=0", "RxPhase=0", "HWStacking=0", "PRF=400", "ADF=400", "SosHigh=100" })
+            foreach (string a in new[] { "IPAddress=127.0.0.1", "Delay_ns=0", "TxPhase=0", "RxPhase=0", "HWStacking=0", "PRF=400", "ADF=400", "SosHigh=100" })
                 dad.SetAttribute(a.Split('=')[0], a.Split('=')[1]);
             root.AppendChild(dad);
             string path = Path.Combine(Path.GetTempPath(), "ExampleConfiguration.xml");

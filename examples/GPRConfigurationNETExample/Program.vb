@@ -6,7 +6,7 @@ Module Program
     Sub Main()
         Dim Config As New GPR_System_Configuration
         Config.Name = "EXAMPLE"
-        Config.AddDAD(0, "192.168.200.200", 0, 0, 0, 400, 400, 100)
+        Config.AddDAD(0, "127.0.0.1", 0, 0, 0, 400, 400, 100)
         Config.AddAntenna("TR600", 1, 0, 0, 0, 0, 0)
         Dim Antenna As GPR_SYSTEM_Antenna = Config.GetAntenna(1)
         Antenna.MyTx.Add(NewRTX("TX", 1, 0))

@@ -20,7 +20,7 @@ Public Class ConfigurationTests
     ''' </summary>
     Private Shared Function BuildSystem() As GPR_System_Configuration
         Dim Config As New GPR_System_Configuration
-        Config.AddDAD(0, "10.0.0.1", 0, 0, 0, 400, 400, 100)
+        Config.AddDAD(0, "127.0.0.1", 0, 0, 0, 400, 400, 100)
         Config.AddAntenna("TR600", 1, 0, 90, 1, 0, 0)
         Dim Antenna As GPR_SYSTEM_Antenna = Config.GetAntenna(1)
         Antenna.MyTx.Add(NewRTX("TX", 1, 0, 0, 600))
@@ -78,7 +78,7 @@ Public Class ConfigurationTests
     <Fact>
     Public Sub RemovingADADTakesItsAntennasAndChannels()
         Dim Config As GPR_System_Configuration = BuildSystem()
-        Config.AddDAD(0, "10.0.0.2", 0, 0, 0, 400, 400, 100)
+        Config.AddDAD(0, "127.0.0.2", 0, 0, 0, 400, 400, 100)
         Config.AddAntenna("TR200", 2, 0, 0, 0, 0, 0)
         Config.GetAntenna(2).MyTx.Add(NewRTX("TX", 1, 0, 0, 200))
         Config.GetAntenna(2).MyRx.Add(NewRTX("RX", 1, 0, 0, 200))
@@ -93,15 +93,15 @@ Public Class ConfigurationTests
         Assert.Equal(200, Config.GetChannel(1).Freq_MHz)
         Assert.Single(Config.ChannelsArray)
 
-        Config.AddDAD(0, "10.0.0.3", 0, 0, 0, 400, 400, 100)
+        Config.AddDAD(0, "127.0.0.3", 0, 0, 0, 400, 400, 100)
         Assert.Equal(New Integer() {1, 2}, New Integer() {Config.DADs(0).Id, Config.DADs(1).Id})
-        Assert.Equal("10.0.0.3", Config.DADs(0).IPAddress)
+        Assert.Equal("127.0.0.3", Config.DADs(0).IPAddress)
     End Sub
 
     <Fact>
     Public Sub LookupsFindPartsById()
         Dim Config As GPR_System_Configuration = BuildSystem()
-        Assert.Equal("10.0.0.1", Config.GetDad(1).IPAddress)
+        Assert.Equal("127.0.0.1", Config.GetDad(1).IPAddress)
         Assert.Equal("TR600", Config.GetAntenna(1).Type)
         Assert.Equal(2, Config.GetChannel(2).IdTX)
         Assert.Equal(90.0F, Config.GetTX(2, 1).Alpha)
