@@ -5,6 +5,9 @@ cd "$(dirname "$0")"
 ./build.sh || exit 1
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 export MONO_IOMAP=all
+# the tests' own temporary folders (missions, B-scans) go into one folder removed after the run
+TMPDIR=$(mktemp -d); export TMPDIR
+trap 'rm -rf "$TMPDIR"' EXIT
 passed=0; failed=0
 for t in tests/GPR.Tests/bin/Debug/net48/GPR.Tests.dll tests/GPR.CsTests/bin/Debug/net48/GPR.CsTests.dll; do
   [ -f "$t" ] || continue
