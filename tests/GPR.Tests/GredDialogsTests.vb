@@ -4,8 +4,7 @@ Imports GRED_Basic
 Imports Xunit
 
 ''' <summary>
-''' 004 dialogs under Xvfb: settings, hyperbola-top picking, information; the unit conversions the
-''' program uses.
+''' 004 dialogs under Xvfb: settings, hyperbola-top picking, information.
 ''' </summary>
 Public Class GredDialogsTests
 
@@ -134,19 +133,6 @@ Public Class GredDialogsTests
         End Using
         Assert.EndsWith("20", CampXText)
         Assert.Equal(2, Rows)
-    End Sub
-
-    <Fact>
-    Public Sub UnitsInCentimetres()
-        Utility.Init(NewTempFolder())
-        Try
-            Utility.InitXUnits("CM")
-            Assert.Equal("[cm]", Utility.NEW_X_AXIS)
-            Assert.Equal("4", Utility.ConvXToNewSTND(1, 0.04))
-            Assert.Equal(0.25, Utility.ConvNewSTNDToX("25"), 6)
-        Finally
-            Utility.InitXUnits("M")
-        End Try
     End Sub
 
 End Class

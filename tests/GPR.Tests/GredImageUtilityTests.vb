@@ -93,8 +93,10 @@ Public Class GredImageUtilityTests
 
     <Fact>
     Public Sub UnitsConvertAndFormat()
+        Utility.Init(NewTempFolder())
         Try
             Utility.InitXUnits("FT")
+            Assert.Equal("[ft]", Utility.NEW_X_AXIS)
             Assert.Equal("3.28", Utility.ConvXToNewSTND(2, 1.0))
             ' An altitude is converted once, like any X value.
             Assert.Equal("3.28", Utility.ConvAltitudeToNewSTND(2, 1.0))
