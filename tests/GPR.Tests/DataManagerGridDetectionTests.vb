@@ -16,16 +16,10 @@ Public Class DataManagerGridDetectionTests
 
     ''' <summary>A DataManager on a fresh zone folder, without GPS (internal positioning).</summary>
     Private Shared Function NewManager(ByVal NChannels As Integer, ByRef Zone As String) As DataManager
-        Dim Folder As String = NewTempFolder()
-        Zone = Path.Combine(Folder, "Zone1")
         ' The conversion tests switch the shared module to the converter mode (SetHDConverterApplication),
         ' which ignores the line zero set here: back to the acquisition mode, as a new process has it.
         GetType(DataManager).Assembly.GetType("DataManagerNET.MyVar").GetField("ApplicationType").SetValue(Nothing, 0)
-        Dim Dm As New DataManager
-        Dm.Init(Folder)
-        Dm.SetWorkingArea(Folder, "P", Zone, "Zone1")
-        Dm.SetRadarConfiguration(NewConfiguration(NChannels, "TEST SYSTEM", NSamples))
-        Return Dm
+        Return AcquisitionSupport.NewManager(Zone, NChannels, NSamples)
     End Function
 
     ''' <summary>
