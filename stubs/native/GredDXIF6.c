@@ -306,7 +306,8 @@ static int scan_next(int *id, int *code, int32_t *wheel, int32_t *clock, int16_t
 
     if (fread(r, 1, 12, scan_fp) != 12 || r[0] != 'D')
         return 0;
-    *code = r[1] - '0';
+    /* DXI_Out and 005 write the code as a digit ("D0"/"D1"), 001's acquisition as its byte */
+    *code = r[1] >= '0' && r[1] <= '9' ? r[1] - '0' : r[1];
     *id = get16(r + 2);
     *wheel = (int32_t)dt_get32(r + 4);
     *clock = (int32_t)dt_get32(r + 8);
@@ -399,7 +400,7 @@ void ReadHeaderScan(int32_t *Version, int32_t *NRec, int32_t *Code)
     }
 }
 
-/* The next sweep record: channel, code (the digit of "D0"/"D1"), time (clock * 1e-5 s), wheel
+/* The next sweep record: channel, code (the digit of "D0"/"D1", or the byte after "D"), time (clock * 1e-5 s), wheel
  * counter and at most CampY samples. NRec becomes -1 at the end of the records. */
 void ReadLineScan(int32_t *NRec, int32_t *IdChannel, int32_t *Code, float *Time, int32_t *Wheel, int16_t *Buf)
 {

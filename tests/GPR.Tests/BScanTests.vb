@@ -165,6 +165,19 @@ Public Class BScanTests
         Assert.Equal(12, B.CampX)
         Assert.Equal(12 * 16, B.CampAll)
         Assert.Equal((2000 + 10 * 5 + 3) * 10.0! / 32768, B.Data_GetValue(5, 3), 5)
+
+        ' The same from a swath recorded through DataManager's acquisition (its own writer).
+        Dim Zone As String = Nothing
+        Dim Manager = AcquisitionSupport.NewManager(Zone, 2, 128)
+        Manager.EnableInternalPositioning(True)
+        AcquisitionSupport.RecordSwath(Manager, 2, 128, 30, False)
+        Dim FromAcquisition As New BScan_Basic_Functions
+        FromAcquisition.Init(Folder)
+        Template = BScanProcessingTests.NewBScan(1, 128, 0.05!, Function(i, j) 0)
+        Template.IdChannel = 2
+        Assert.True(FromAcquisition.FileScan_Open(Path.Combine(Zone, "RAW_000001.Scan"), 2, 0, Template))
+        Assert.Equal(30, FromAcquisition.CampX)
+        Assert.Equal(AcquisitionSupport.SyntheticSweep(128, 8000, 99)(9) * 10.0! / 32768, FromAcquisition.Data_GetValue(5, 9), 5)
     End Sub
 
     <Fact>
