@@ -9,21 +9,8 @@ Imports Xunit
 ''' </summary>
 Public Class GredImageUtilityTests
 
-    ''' <summary>A B-scan in memory (Data_InitFromData), 0.1 ns samples at 1e8 m/s, in a folder with temp.</summary>
     Private Shared Function NewBScan(ByVal CampX As Integer, ByVal CampY As Integer, ByVal Fill As Func(Of Integer, Integer, Single)) As BScan_Basic_Functions
-        Dim Folder As String = NewTempFolder()
-        Directory.CreateDirectory(Path.Combine(Folder, "temp"))
-        Dim B As New BScan_Basic_Functions
-        B.Init(Folder)
-        Dim V(CampX * CampY) As Single
-        For i As Integer = 1 To CampX
-            For j As Integer = 1 To CampY
-                V((i - 1) * CampY + j) = Fill(i, j)
-            Next
-        Next
-        B.Data_InitFromData(Folder, 1, 1, "HH", 600, 0, 0, 0, 0, 0.05!, 0.0000000001!, 100000000.0!, CampX, CampY, V)
-        B.ProcessSettings.Init(B)
-        Return B
+        Return BScanProcessingTests.NewBScan(CampX, CampY, 0.05!, Fill)
     End Function
 
     <Fact>
