@@ -453,9 +453,11 @@ Friend Class ACQ_Sweep
         End If
     End Sub
     ''' <summary>
-    ''' ValidCamp is set only here. Example: Camp 512, IndexYOffset 41 gives ValidCamp 472.
+    ''' ValidCamp is set only here: the whole trace with the step off; with it on, for example Camp
+    ''' 512 and IndexYOffset 41 give ValidCamp 472.
     ''' </summary>
     Public Sub Process_ShiftUp(ByVal IndexYOffset As Integer, ByVal Enabled As Boolean)
+        ValidCamp = Camp
         If Enabled Then
             ShiftSoilcalibration(Camp, IndexYOffset, StndProcessedData(1))
             ValidCamp = Camp - IndexYOffset + 1
@@ -463,8 +465,8 @@ Friend Class ACQ_Sweep
     End Sub
 
     ''' <summary>
-    ''' Uses ValidCamp, so Process_ShiftUp must have run enabled first; otherwise ValidCamp holds
-    ''' its previous value, 0 on a new instance. MeanSweep must hold ValidCamp+1 elements.
+    ''' Uses ValidCamp, so Process_ShiftUp must have run first. MeanSweep must hold ValidCamp+1
+    ''' elements.
     ''' </summary>
     Public Sub Process_BackGroundRemoval(ByVal DataType As Integer, ByVal MeanSweep() As Single, ByVal Enabled As Boolean)
         If Enabled Then

@@ -529,7 +529,7 @@ Friend Class Detection_Layer
         Dim DataMaxRif As Single = 0
 
         IdSampleMin = DepthMin / PropVel + 1
-        IdSampleMax = DepthMax / PropVel + 1
+        IdSampleMax = Math.Min(DepthMax / PropVel + 1, MyArraySystem.Channels(0).NSamples)
         Nc = IdSampleMax - IdSampleMin + 1
 
         MySwath.AcqScan.BScans(IdChannel).GetData(3, IdSweep, IdSweep, IdSampleMin, IdSampleMax, Data)

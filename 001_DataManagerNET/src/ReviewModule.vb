@@ -343,7 +343,12 @@ Module ReviewModule
         Dim IdFile(512) As Integer
         Dim SF As ScanFileInfo
 
-        NCamp = 0
+        ' The depth range is clamped to the samples a sweep holds in this DataType's files: the
+        ' detection file (4) holds one value a layer.
+        NCamp = nSamplers(IdChannel)
+        For i = 1 To FilesScan.Count
+            If FilesScan(i).IdSwath = IdSwath And FilesScan(i).DataType = DataType Then NCamp = FilesScan(i).nSamplers(IdChannel)
+        Next
         ' CInt rounds to the nearest index. With XOffset 0.2 and XCell 0.05, X = 1.0 gives sweep
         ' 17.
         IdXmin = CInt((XMin - XOffset(IdChannel)) / XCell(IdChannel) + 1)
@@ -353,10 +358,10 @@ Module ReviewModule
 
         IdDepthMin = CInt(DepthMin / DepthCell(IdChannel) + 1)
         IdDepthMin = Math.Max(IdDepthMin, 1)
-        IdDepthMin = Math.Min(IdDepthMin, nSamplers(IdChannel))
+        IdDepthMin = Math.Min(IdDepthMin, NCamp)
         IdDepthMax = CInt(DepthMax / DepthCell(IdChannel) + 1)
         IdDepthMax = Math.Max(IdDepthMax, 1)
-        IdDepthMax = Math.Min(IdDepthMax, nSamplers(IdChannel))
+        IdDepthMax = Math.Min(IdDepthMax, NCamp)
 
         CampDepth = IdDepthMax - IdDepthMin + 1
         ReDim Depth(CampDepth)
@@ -541,10 +546,10 @@ Module ReviewModule
                 IdDepthMax = Math.Min(IdDepthMax, CS.CampDepth)
             End If
 
-            ' The marker-to-sweep table is rebuilt only when the array or swath changes. A new
-            ' marker range on the same swath and array reuses the earlier table.
+            ' The marker-to-sweep table covers all the swath's markers and is rebuilt only when the
+            ' array or swath changes. A new marker range on the same swath and array reuses it.
             If IdArray <> CS_IdArray Or IdSwath <> CS_IdSwath Then
-                GetSweepsBetweenMarkers(IdArray, IdMarker1, IdMarker2, IdSweep1_Array, IdSweep2_Array)
+                GetSweepsBetweenMarkers(IdArray, 1, MyTrajectoryManager.NMarkers, IdSweep1_Array, IdSweep2_Array)
             End If
             IdSweepFirst = CS_Idsweep1(IdMarker1)
             CampX = CS_Idsweep2(IdMarker2 - 1) - IdSweepFirst + 1

@@ -255,4 +255,52 @@ Public Class DataManagerGridDetectionTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub SoilStepOffKeepsTheProcessedData()
+        Dim Zone As String = Nothing
+        Dim Dm As DataManager = NewManager(2, Zone)
+        Try
+            Dm.SetProcessingParameter("HH 600 SOIL_SAMPLE F")
+            Dm.EnableInternalPositioning(True)
+            RecordSwath(Dm, 2, NSamples, 200, False)
+            Dm.SelectSwath(1)
+            Dim XMin As Single = 3, XMax As Single = 5, CampX, CampDepth As Integer
+            Dim Depths() As Single = Nothing, Values() As Short = Nothing
+            Dm.GetBscan(1, 2, XMin, XMax, 0, 10, CampX, CampDepth, Depths, Values)
+            Assert.Contains(Values, Function(V) Math.Abs(V) > 1000)
+        Finally
+            Dm.SetProcessingParameter("HH 600 SOIL_SAMPLE T")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub DetectionAtTheTraceDepthIsStoredAndThreeSwathsReadBack()
+        Dim Zone As String = Nothing
+        Dim Dm As DataManager = NewManager(9, Zone)
+        Try
+            ' MAX_DEPTH stays at its default, the trace's depth (2 m)
+            Dm.SetProcessingParameter("AUTOMATIC DETECTION ON")
+            Dm.SetProcessingParameter("HH 600 DETECTION F 0.5 1 100 3")
+            Dm.EnableInternalPositioning(True)
+            For IdSwath As Integer = 1 To 3
+                Assert.Equal(100, RecordSwath(Dm, 9, NSamples, 100, False))
+            Next
+        Finally
+            Dm.SetProcessingParameter("AUTOMATIC DETECTION OFF")
+        End Try
+        Dim XMin, XMax As Single, CampX, CampDepth As Integer
+        Dim Depths() As Single = Nothing, Values() As Short = Nothing
+        For IdSwath As Integer = 1 To 3
+            Dm.SelectSwath(IdSwath)
+            XMin = 1 : XMax = 3
+            Dm.GetBscan(2, 1, XMin, XMax, 0, 10, CampX, CampDepth, Depths, Values)
+            Assert.Equal(NSamples, CampDepth)
+            Assert.Equal(20000S, Values(CampDepth * 10 + 9))
+        Next
+        ' the detection data: one value a layer
+        XMin = 0 : XMax = 10
+        Dm.GetBscan(1, 4, XMin, XMax, 0, 10, CampX, CampDepth, Depths, Values)
+        Assert.Equal(20, CampDepth)
+    End Sub
+
 End Class

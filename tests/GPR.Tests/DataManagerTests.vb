@@ -151,6 +151,21 @@ Public Class DataManagerTests
         Assert.False(Directory.Exists(Path.Combine(Zone, "Swath_0001")))
     End Sub
 
+    <Fact> Public Sub FirstStoredCscanRequestStartsAtMarker3()
+        Dim Zone As String = ""
+        Dim Manager As DataManager = NewManager(Zone, NCh, NSamp)
+        For IdSwath As Integer = 1 To 3
+            RecordSwath(Manager, NCh, NSamp, 100, True)
+        Next
+        ' swath 3: no earlier test has made a C-scan request on it
+        Manager.SelectSwath(3)
+        Dim Window() As Short = Nothing, All() As Short = Nothing, N1, N2 As Integer
+        Assert.Equal(0, Manager.GetCscan(1, 1, 3, 3, 6, 0, 2, N1, Window))
+        Assert.Equal(30, N1)
+        Manager.GetCscan(1, 1, 3, 1, 10, 0, 2, N2, All)
+        Assert.Equal(All(21), Window(1))
+    End Sub
+
     <Fact> Public Sub ProcessThisSwathReplaysTheRawSweeps()
         Dim Zone As String = ""
         Dim Manager As DataManager = NewManager(Zone, NCh, NSamp)
