@@ -679,9 +679,10 @@ Public Class BScan_Basic_Functions
     Public Sub GetMarkersCode()
         Dim IdSweep, IdSample, Kad1 As Integer
 
-        ' Codes are written from index 1, one per sweep.
+        ' Codes are written from index 1, one per sweep, in the order the sweeps show.
         ReDim MkrByte(CampX)
         Call LoadMarkersFromDT(MkrByte(1), CampX)
+        If InvertedDirection Then Array.Reverse(MkrByte, 1, CampX)
         ' visualizzazione mkr
         For IdSweep = 1 To CampX
             If MkrByte(IdSweep) > 0 Then
@@ -929,8 +930,15 @@ Public Class BScan_Basic_Functions
         ' definisce altri parametri
         YCell = YTimeCell * PropVel / 2.0!
         ' An inverted profile mirrors the antenna layout and moves the mounting offset back by the
-        ' profile length. Example: offset 2 with 101 sweeps of 0.1 gives -8.
+        ' profile length. Example: offset 2 with 101 sweeps of 0.1 gives -8. Its markers move with
+        ' their sweeps and stay sorted: stored sweep 3 of 10 shows as sweep 8.
         If InvertedDirection = True Then
+            For I = 1 To Markers.Count
+                SingPointIntent = Markers(I)
+                SingPointIntent.IdSWeep = CampX - SingPointIntent.IdSWeep + 1
+                Markers.Remove(I)
+                Markers.Add(SingPointIntent, , 1)
+            Next
             XTx = -XTx
             YTx = -YTx
             XRx = -XRx
@@ -1325,6 +1333,7 @@ Public Class BScan_Basic_Functions
             Call File_LoadAllData()
             ReDim MkrByte(CampX)
             LoadMarkersFromDT(MkrByte(1), CampX)
+            If InvertedDirection Then Array.Reverse(MkrByte, 1, CampX)
 
             For IdSWeep = 1 To CampX
                 If MkrByte(IdSWeep) = 7 Then
@@ -1335,9 +1344,9 @@ Public Class BScan_Basic_Functions
 
         CampUsed = (IdSweep2 - IdSweep1 + 1)
         Length = CampUsed * CampY
-        ' X of the first sweep written, passed as the X offset of the piece. Example: IdSweep1
-        ' 101, XOffset 0 and XCell 0.05 give 5.0.
-        JStartSweep = (IdSweep1 - 1) * XCell + XOffset
+        ' Mounting offset of the first sweep written, passed as the X offset of the piece;
+        ' reopening adds the Tx-Rx midpoint. Example: IdSweep1 101, offset 0 and XCell 0.05 give 5.0.
+        JStartSweep = (IdSweep1 - 1) * XCell + XOffsetMounting
         ReDim SweepOut(Length)
         NIdsample = 0
         KAD0 = (IdSweep1 - 1) * CampY
@@ -1353,9 +1362,9 @@ Public Class BScan_Basic_Functions
         SetName(FileName, Len(FileName))
 
         If Direction = "T" Then
-            TCoord = YOffset
+            TCoord = YOffsetMounting
         Else
-            LCoord = YOffset
+            LCoord = YOffsetMounting
         End If
         ' Marker codes for this piece start at MkrByte(IdSweep1), one per sweep.
         WriteFileDTMkrs(CampUsed, CampY, YTx, XTx, YRx, XRx, FreqTx, AlphaTx, AlphaRx, TCoord, LCoord, JStartSweep, TSoilSample, IdSwat, IdScan, IdChannel, PropVel, XCell, YTimeCell, AD_Offset, MkrByte(IdSweep1), SweepOut(1))
@@ -1554,7 +1563,7 @@ Public Class BScan_Basic_Functions
         Next
         ChDir(ApplicationPath)
         SetName(FileName, Len(FileName))
-        WriteFileDTMkrs(CampXReduction, CampY, YTx, XTx, YRx, XRx, FreqTx, AlphaTx, AlphaRx, TCoord, LCoord, XOffset, TSoilSample, IdSwat, IdScan, IdChannel, PropVel, XCellReduction, YTimeCell, AD_Offset, ValueMark(1), SweepOut(1))
+        WriteFileDTMkrs(CampXReduction, CampY, YTx, XTx, YRx, XRx, FreqTx, AlphaTx, AlphaRx, TCoord, LCoord, XOffsetMounting, TSoilSample, IdSwat, IdScan, IdChannel, PropVel, XCellReduction, YTimeCell, AD_Offset, ValueMark(1), SweepOut(1))
         WriteHeaderDT(FileName, Len(FileName))
 
         ReDim SweepOut(0)

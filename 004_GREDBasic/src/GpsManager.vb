@@ -58,6 +58,16 @@ Public Class GpsManager
             End Select
 
             ChecMarkers()
+            ' Everything above runs in acquisition order. An inverted profile shows its sweeps
+            ' last first, so its markers move with them and stay sorted.
+            If MyBscan.InvertedDirection Then
+                For i As Integer = 1 To Markers.Count
+                    Dim p As SinglePoint = Markers(i)
+                    p.IdSWeep = MyBscan.CampX - p.IdSWeep + 1
+                    Markers.Remove(i)
+                    Markers.Add(p, , 1)
+                Next
+            End If
         End If
     End Sub
 

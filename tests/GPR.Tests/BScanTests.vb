@@ -142,6 +142,46 @@ Public Class BScanTests
     End Sub
 
     <Fact>
+    Public Sub PiecesReopenAtThePositionOfTheirSweeps()
+        ' 40 sweeps; the Tx-Rx midpoint lies at X 0.1, Y 0.03.
+        Dim W = BScanProcessingTests.NewBScan(40, 32, 0.05!, Function(i, j) 100.0! * i + j)
+        W.XTx = 0 : W.YTx = 0 : W.XRx = 0.2! : W.YRx = 0.06!
+        W.File_WriteData("DT")
+        Dim B = Opened(W.Directory, "LM010001.DT", False)
+        B.File_WritePartialFile(Path.Combine(W.Directory, "LM010002.DT"), 1, 20)
+        B.File_WritePartialFile(Path.Combine(W.Directory, "LM010003.DT"), 21, 40)
+        B.File_WriteReductedFile(Path.Combine(W.Directory, "LM010004.DT"), 2)
+        For Each Piece In {Tuple.Create("LM010002.DT", 0.1), Tuple.Create("LM010003.DT", 1.1), Tuple.Create("LM010004.DT", 0.1)}
+            Dim P = Opened(W.Directory, Piece.Item1, False)
+            Assert.Equal(Piece.Item2, P.X(1), 4)
+            Assert.Equal(0.03!, P.YOffset, 4)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub InvertedProfileMarkersStayOnTheSweepsOfTheirData()
+        Dim W = Written()
+        AppendToHeader(W, "<MARKER>", "3,7", "<MARKER>", "8,5")
+        ' A copy holding the markers as bytes on stored sweeps 3 and 8; both then marked inverted.
+        Opened(W.Directory, "LM010001.DT", False).File_WriteReductedFile(Path.Combine(W.Directory, "LM010002.DT"), 1)
+        AppendToHeader(W, "<INVERTED_DIRECTION>")
+        File.AppendAllLines(Path.Combine(W.Directory, "LM010002.HDR_DT"), {"<INVERTED_DIRECTION>"})
+
+        Dim B = Opened(W.Directory, "LM010001.DT")
+        Assert.Equal({3, 8}, {B.Markers(1).IdSweep, B.Markers(2).IdSweep})
+        Assert.Equal({5, 7}, {B.Markers(1).Code, B.Markers(2).Code})
+        Assert.Equal(807.0!, B.Data_GetValue(3, 7))
+        ' The marker bytes, cut into a piece of the copy as it shows.
+        Dim R = Opened(W.Directory, "LM010002.DT")
+        R.GetMarkersCode()
+        R.File_WritePartialFile(Path.Combine(W.Directory, "LM010003.DT"), 1, 10)
+        Dim P = Opened(W.Directory, "LM010003.DT")
+        Assert.Equal({3, 8}, {P.Markers(1).IdSweep, P.Markers(2).IdSweep})
+        Assert.Equal({5, 7}, {P.Markers(1).Code, P.Markers(2).Code})
+        Assert.Equal(807.0!, P.Data_GetValue(3, 7))
+    End Sub
+
+    <Fact>
     Public Sub RawScanFromTheAcquisitionWriterIsRead()
         Dim Folder As String = NewTempFolder()
         Dim Out As New DataManagerNET.DXI_Out

@@ -63,6 +63,13 @@ Public Class GredGeographyTests
         Assert.Equal(0.0, First.TimeStamp)
         ' 0.01' of latitude further north on each fix (about 18.5 m).
         Assert.InRange(CDbl(Markers(3).YUTM) - First.YUTM, 18.4, 18.6)
+
+        ' Inverted, the profile shows sweep 16 first: the first fix moves with it to sweep 16.
+        File.AppendAllLines(Path.Combine(Folder, "LM010001.HDR_DT"), {"<INVERTED_DIRECTION>"})
+        B.File_Open(DT)
+        B.GetGpsMarkers("", False, 4, 180, 1000, 0, 0, 3, Markers)
+        Assert.Equal({1, 6, 11, 16, 21}, Enumerable.Range(1, Markers.Count).Select(Function(i) CInt(Markers(i).IdSWeep)).ToArray())
+        Assert.Equal(KnownN, Markers(4).YUTM, 1)
     End Sub
 
     <Fact>
