@@ -916,7 +916,9 @@ Public Class DXI_In
                 BScanData(Idp) = New BScanData
                 IdSweepMin2 = Math.Max(1, (UsedXmin - SystemConfig.Channels(Idp - 1).Xs) / SystemConfig.Channels(Idp - 1).XCell + 1)
                 IdSweepMax2 = (UsedXmax - SystemConfig.Channels(Idp - 1).Xs) / SystemConfig.Channels(Idp - 1).XCell + 1
-                ' Sized with the samples of this swath's files of this DataType, not of the header read last.
+
+                ' Sized with the samples of this swath's files of this DataType, not of the header
+                ' read last.
                 For Each ArrayX In FileList
                     If ArrayX.IdSwath = IdSwath And ArrayX.DataType = DataType Then nSamplers(Idp) = ArrayX.nSamplers(Idp)
                 Next
