@@ -479,7 +479,7 @@ Class ACQ_ChArray
                         End If
                     Next
 
-                    For j = Me.IdSample2 To Me.CampY
+                    For j = Me.IdSample2 + 1 To Me.CampY
                         Me.MySweeps(i).MigratedData(j) = 0
                     Next
                 End If
@@ -780,10 +780,6 @@ Class ACQ_ChArray
             Else
                 AverageMin(j) = 0.995F * AverageMin(j) + 0.004999995F * Sums(j) * Threshold
             End If
-        Next
-
-        For j = 1 To MyVar.NumLayersForDetection(Me.BScans(1).IdChannel)
-            AverageMin(j) = Me.BScans(1).ProcessSettings.DetectionThreshold_dB
         Next
 
         For i = 1 To Me.NBscans
