@@ -670,7 +670,9 @@ Class ACQ_Channel
         Dim FreqMin As Single
         Dim FreqMax As Single
         If UCase(Mid(Command, 1, 12)) = "FILTER_FIR_Y" Then
-            For I = 1 To CampX
+            FreqMin = ProcessSettings.FirYFreqMin
+            FreqMax = ProcessSettings.FirYFreqMax
+            For I = 1 To Math.Min(CampX, StoredSWeeps)
                 MySweeps(I).Process_Init(2)
                 MySweeps(I).Process_FIR(FreqMin, _
                                         FreqMax, _
@@ -681,7 +683,7 @@ Class ACQ_Channel
             For I = 1 To CampY
                 MeanSweep(I) = 0
             Next
-            For I = 1 To CampX
+            For I = 1 To Math.Min(CampX, StoredSWeeps)
                 MySweeps(I).Data_GetAverageArray(2, I, MeanSweep)
             Next
             ' The mean is shifted so sample IndexYOffset becomes sample 1, matching the sweeps
@@ -690,7 +692,7 @@ Class ACQ_Channel
             For I = IndexYOffset To CampY
                 MeanSweep(I - IndexYOffset + 1) = MeanSweep(I)
             Next
-            For I = 1 To CampX
+            For I = 1 To Math.Min(CampX, StoredSWeeps)
                 MySweeps(I).Process_ShiftUp(IndexYOffset, True)
             Next
 
@@ -698,20 +700,20 @@ Class ACQ_Channel
             For I = 1 To CampY
                 MeanSweep(I) = 0
             Next
-            For I = 1 To CampX
+            For I = 1 To Math.Min(CampX, StoredSWeeps)
                 MySweeps(I).Data_GetAverageArray(2, I, MeanSweep)
             Next
-            For I = 1 To CampX
+            For I = 1 To Math.Min(CampX, StoredSWeeps)
                 MySweeps(I).Process_BackGroundRemoval(2, MeanSweep, True)
             Next
         ElseIf UCase(Mid(Command, 1, 7)) = "STC_LIN" Then
             ComputeSTCLin(1, CampX, STC)
-            For I = 1 To CampX
+            For I = 1 To Math.Min(CampX, StoredSWeeps)
                 MySweeps(I).Process_DynamicCompensation(2, STC, True)
             Next
         ElseIf UCase(Mid(Command, 1, 10)) = "STC_SMOOTH" Then
             ComputeSTCSmooth(1, CampX, STC)
-            For I = 1 To CampX
+            For I = 1 To Math.Min(CampX, StoredSWeeps)
                 MySweeps(I).Process_DynamicCompensation(2, STC, True)
             Next
         ElseIf UCase(Mid(Command, 1, 12)) = "MIGRATION_TD" Then
@@ -1403,6 +1405,7 @@ Class ACQ_Channel
             ConvInt2ToReal(ToT, J2Buffer(1), Value(1))
             n = 0
             For i = 1 To CampX
+                n = (i - 1) * CampDepth
                 For y = IndexY1 To IndexY2
                     n += 1
                     Value(n) = Value(n) * STC(y)
