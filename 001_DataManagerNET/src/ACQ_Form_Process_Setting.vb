@@ -24,6 +24,7 @@ Friend Class ACQ_Form_Process_Setting
         Next
 
         View = False
+        Ok = False
         ' Returns once a button handler sets Visible to False.
         Me.ShowDialog()
         View = Ok
