@@ -483,7 +483,7 @@ Friend Class ACQ_Scan
         i = BScans(IdChannel).ACQ_AddSweep(ClockCounter, TimeStamp, Code, WheelStepCounter, myWheelStepCounter, Xs, J2Buffer)
 
         MySwath.TrajectoryManager.DataAcquiring = DataAcquiring
-        If DataAcquiring Then
+        If DataAcquiring AndAlso ArrayIndex(IdChannel) > 0 Then
             ' Real-time 3D processing runs only for the array this channel was grouped into, using
             ' ArrayIndex from TestAntennaArray.
             AntennasArrays(ArrayIndex(IdChannel)).Process3D_RealTime()
