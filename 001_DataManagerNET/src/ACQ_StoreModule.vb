@@ -79,7 +79,7 @@ Module ACQ_StoreModule
                 End While
                 str2 = Mid(str2, pos)
                 pos = 1
-                While (Not Mid(str2, pos, 1) = " ")
+                While (pos <= Len(str2) AndAlso Not Mid(str2, pos, 1) = " ")
                     pos += 1
                 End While
                 ' Polarization is the last two characters of the first token, so "HH 400 GAIN 3"
@@ -90,7 +90,7 @@ Module ACQ_StoreModule
                 End While
                 str2 = Mid(str2, pos)
                 pos = 1
-                While (Not Mid(str2, pos, 1) = " ")
+                While (pos <= Len(str2) AndAlso Not Mid(str2, pos, 1) = " ")
                     pos += 1
                 End While
                 ' The slice includes the trailing space, and CInt still reads "400 " as 400.
