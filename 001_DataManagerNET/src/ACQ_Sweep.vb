@@ -362,7 +362,9 @@ Friend Class ACQ_Sweep
     Public Sub Data_GetArray(ByVal DataType As Integer, ByVal IndexOffset As Integer, ByRef ArrayValue() As Single)
         Select Case DataType
             Case 1
-                CopyArray(Camp, 1.0, RawData(1), ArrayValue(1 + IndexOffset))
+                For I As Integer = 1 To Camp
+                    ArrayValue(I + IndexOffset) = RawData(I)
+                Next
             Case 2
                 CopyArray(Camp, 1.0, StndProcessedData(1), ArrayValue(1 + IndexOffset))
             Case 3
@@ -378,7 +380,9 @@ Friend Class ACQ_Sweep
     Public Sub Data_GetArray(ByVal DataType As Integer, ByVal IndexOffset As Integer, ByVal MaxCamp As Integer, ByRef ArrayValue() As Single)
         Select Case DataType
             Case 1
-                CopyArray(MaxCamp, 1.0, RawData(1), ArrayValue(1 + IndexOffset))
+                For I As Integer = 1 To MaxCamp
+                    ArrayValue(I + IndexOffset) = RawData(I)
+                Next
             Case 2
                 CopyArray(MaxCamp, 1.0, StndProcessedData(1), ArrayValue(1 + IndexOffset))
             Case 3
@@ -397,7 +401,11 @@ Friend Class ACQ_Sweep
         Else
             Select Case DataType
                 Case 1
-                    MeanArray(nStep, Camp, RawData(1), ArrayValue(1))
+                    Dim RawAsSingle(Camp) As Single
+                    For I As Integer = 1 To Camp
+                        RawAsSingle(I) = RawData(I)
+                    Next
+                    MeanArray(nStep, Camp, RawAsSingle(1), ArrayValue(1))
                 Case 2
                     MeanArray(nStep, Camp, StndProcessedData(1), ArrayValue(1))
                 Case 3
