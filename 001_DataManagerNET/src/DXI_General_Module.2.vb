@@ -30,7 +30,7 @@ Public Class DXI_Channel
         CampX = 0
         ' The channel starts with an empty range. NewSweep then sets IdSweepMax, so after n sweeps
         ' IdSweepMax = IdSweepMin + n - 1.
-        IdSweepMax = IdSweepMin
+        IdSweepMax = IdSweepMin - 1
     End Sub
 
     Public Function NewSweep(ByRef RecIndex As Long) As Boolean
@@ -134,7 +134,7 @@ Friend Class DXI_Scan
             nSamplers(i) = Math.Min(SystemConfig.Channels(j).NSamples, MaxSamplersForSweep)
             Channels(i).Init(SystemConfig.Channels(j), 1, MaxSweep, MyDataType)
         Next
-        ProcessingSteps.Clear()
+        ProcessingSteps = New Collection
         For j = 1 To Processing_Steps.Count
             ProcessingSteps.Add(Processing_Steps(j))
         Next j
@@ -172,7 +172,7 @@ Friend Class DXI_Scan
             ' without gaps across scans.
             Channels(i).Init(SystemConfig.Channels(j), PreviousScan.Channels(i).IdSweepMax + 1, PreviousScan.Channels(i).IdSweepMax + MaxSweep, MyDataType)
         Next
-        ProcessingSteps.Clear()
+        ProcessingSteps = New Collection
         For i = 1 To Processing_Steps.Count
             ProcessingSteps.Add(Processing_Steps(i))
         Next i
@@ -189,7 +189,7 @@ Friend Class DXI_Scan
         If (NoData) Then Exit Sub
         For k = 1 To Channels(IdChannel).CampX
             Camp = 0
-            GetData(IdChannel, k, 1, nSamplers(IdChannel), Camp, J2Buffer)
+            GetData(IdChannel, Channels(IdChannel).IdSweepMin + k - 1, 1, nSamplers(IdChannel), Camp, J2Buffer)
             ' The native routine converts NSamples values into Value starting at 1 + IdOffset.
             ' Value must have room for CampX * NSamples entries past the offset.
             ConvInt2ToReal(Channels(IdChannel).NSamples, J2Buffer(1), Value(1 + IdOffset))
