@@ -251,8 +251,8 @@ Public Function AddSweep(ByVal Interpolated As Boolean _
 
         ' The header overwrites any file of that name, and the sweep data is appended after it.
         My.Computer.FileSystem.WriteAllBytes(File_Name, HeaderBytes, False)
-        ReDim ScanBytes(Pointer)
-        For I = 0 To Pointer
+        ReDim ScanBytes(Pointer - 1)
+        For I = 0 To Pointer - 1
             ScanBytes(I) = DataBytes(I)
         Next I
         My.Computer.FileSystem.WriteAllBytes(File_Name, ScanBytes, True)
@@ -311,8 +311,8 @@ Public Function AddSweep(ByVal Interpolated As Boolean _
 
         My.Computer.FileSystem.WriteAllText(File_Name, VHScan, False)
 
-        ReDim ScanBytes2(Pointer)
-        For I = 0 To Pointer
+        ReDim ScanBytes2(Pointer - 1)
+        For I = 0 To Pointer - 1
             ScanBytes2(I) = DataBytes(I)
         Next I
         My.Computer.FileSystem.WriteAllBytes(File_Name, ScanBytes2, True)
