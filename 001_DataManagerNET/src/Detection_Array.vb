@@ -160,6 +160,7 @@ Class Detection_Array
             If Pipes(s).MyNPoints = 0 Then
                 'Elimina il pipe dalla lista
                 RemoveThisPipeFromTheList(s)
+                s = s - 1
             End If
         End While
 
