@@ -453,10 +453,12 @@ Friend Class Detection_Layer
         For P = XCampath To CampX - 4
             For J = 0 To 1
                 Dim IT As Integer = 1
-                Do While MyTracks(IT).Status <> 0
+                Dim NTry As Integer = 0
+                Do While (MyTracks(IT).Status <> 0) And (NTry < Max__Tracks)
                     IT = (IT Mod Max__Tracks) + 1
+                    NTry += 1
                 Loop
-                MyTracks(IT).CheckTPipe(Me, P, (J = 1))
+                If MyTracks(IT).Status = 0 Then MyTracks(IT).CheckTPipe(Me, P, (J = 1))
             Next J
         Next P
 
@@ -595,7 +597,7 @@ Friend Class Detection_Layer
             Loop
         End If
 
-        FindDepth = (IdSampleMin + I2) * PropVel
+        FindDepth = (IdSampleMin + I2 - 2) * PropVel
 
     End Function
 
