@@ -319,8 +319,8 @@ Friend Class Detection_Track
         IdX(NPoints) = IdX(NPoints - 1) + DeltaX(DeltaIndex)
         IdY(NPoints) = IndexY
 
-        Score += ByteValue
-        MaxIndexX = Math.Max(IndexX, MaxIndexX)
+        Score = CByte(Math.Min(CInt(Score) + ByteValue, CInt(Byte.MaxValue)))
+        MaxIndexX = Math.Max(IdX(NPoints), MaxIndexX)
         Mustcontinue = True
 
       End If
