@@ -196,6 +196,7 @@ Partial Module MyVar
             Dim iCar As Integer
             iCar = FreeFile()
             FileOpen(iCar, FileName, OpenMode.Input)
+            Try
             Do While Not EOF(iCar)
 
                 ' Tags are matched case-insensitively. Lines matching no tag are skipped, so a
@@ -247,7 +248,9 @@ Partial Module MyVar
                         AcqLogEnabled = True
                 End Select
             Loop
+            Finally
             FileClose(iCar)
+            End Try
 
         End If
 
