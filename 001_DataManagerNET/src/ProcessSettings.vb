@@ -130,6 +130,7 @@ Public Class ProcessSettings
 
             Dim Index As Integer = FreeFile()
             FileOpen(Index, CommandFileName, OpenMode.Input)
+            Try
             ' Each line is uppercased and compared as a tag. A matching tag reads its values from
             ' the lines that follow. Any line that matches no tag is skipped.
             Do While Not EOF(Index)
@@ -212,7 +213,9 @@ Public Class ProcessSettings
 
                 End Select
             Loop
+            Finally
             FileClose(Index)
+            End Try
         End If
 
         ' This always replaces the polarization-specific low thresholds and any file value. For
