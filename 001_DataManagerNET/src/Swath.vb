@@ -207,9 +207,9 @@ Friend Class Swath
     Public Sub GetBscan(ByVal ChannelIndex As Integer, ByVal DataType As Integer, ByRef XMin As Single, ByRef XMax As Single, ByVal DepthMin As Single, ByVal DepthMax As Single, ByRef CampX As Integer, ByRef CampDepth As Integer, ByRef Depth() As Single, ByRef Value() As Short)
         MyData(DataType).GetBscan(ChannelIndex, XMin, XMax, DepthMin, DepthMax, CampX, CampDepth, Depth, Value)
 
-        ' For DataType 2 this reads AcqScan.BScans, so it needs an active acquisition. STC1 is
-        ' applied to the returned buffer only when the processing settings leave it off.
-        If DataType = 2 And Not AcqScan.BScans(ChannelIndex).ProcessSettings.EnabledSTC1 = True Then
+        ' For DataType 2 this reads AcqScan.BScans, so it is skipped when no acquisition is active.
+        ' STC1 is applied to the returned buffer only when the processing settings leave it off.
+        If DataType = 2 AndAlso AcqScan IsNot Nothing AndAlso Not AcqScan.BScans(ChannelIndex).ProcessSettings.EnabledSTC1 = True Then
             'Se non mi stato il dispone l'applicazione
             AcqScan.BScans(ChannelIndex).ApplySTC1toThisData(DepthMin, CampX, CampDepth, Value)
         End If
@@ -528,7 +528,7 @@ Friend Class Swath
 
     Public Function GetTargets(ByRef TCoord1 As Single, ByRef TCoord2 As Single) As Integer
         GetTargets = 0
-        If AutomaticDetectionEnabled Then
+        If AutomaticDetectionEnabled AndAlso MyDetectionSwath IsNot Nothing Then
             GetTargets = MyDetectionSwath.GetTargets(TCoord1, TCoord2)
         End If
     End Function
@@ -539,7 +539,7 @@ Friend Class Swath
     ''' </summary>
     Public Sub GetTargetOfIndex(ByVal IndexOfTheList As Integer, ByRef Id As Integer, ByRef Direction As String, ByRef nPoints As Integer, ByRef IdChannel() As Integer, ByRef X() As Single, ByRef Y() As Single, ByRef Depth() As Single, ByRef PropVel() As Single)
         Dim Credits As Integer
-        If AutomaticDetectionEnabled Then
+        If AutomaticDetectionEnabled AndAlso MyDetectionSwath IsNot Nothing Then
             nPoints = 0
             MyDetectionSwath.GetTargetOfIndex(IndexOfTheList, Id, Credits, Direction, nPoints, IdChannel, X, Y, Depth, PropVel)
         End If
@@ -547,7 +547,7 @@ Friend Class Swath
 
     Public Sub GetTargetOfIndex(ByVal IndexOfTheList As Integer, ByRef Id As Integer, ByRef Direction As String, ByRef Credits As Integer, ByRef nPoints As Integer, ByRef IdChannel() As Integer, ByRef X() As Single, ByRef Y() As Single, ByRef Depth() As Single, ByRef PropVel() As Single)
         nPoints = 0
-        If AutomaticDetectionEnabled Then
+        If AutomaticDetectionEnabled AndAlso MyDetectionSwath IsNot Nothing Then
             MyDetectionSwath.GetTargetOfIndex(IndexOfTheList, Id, Credits, Direction, nPoints, IdChannel, X, Y, Depth, PropVel)
         End If
     End Sub
