@@ -66,7 +66,7 @@ Public Class TrajectoryManager
         Dim P0 As Marker, m As Single = 2
         P0 = New Marker
         If NMarkers > 1 Then
-            If LastIdSweep > Points(NMarkers).IdSweep Then
+            If LastIdSweep > Points(NMarkers).IdSweep And Points(NMarkers).IdSweep <> Points(NMarkers - 1).IdSweep Then
                 ' Ratio of the remaining sweeps to the last marker-to-marker sweep step. Example:
                 ' markers at sweeps 100 and 120 with LastIdSweep 130 give m = 0.5, so the new
                 ' point lies half a step past the last one.
@@ -94,7 +94,7 @@ Public Class TrajectoryManager
             ' 3, 4 and 5 give 0, 3, 7, 12.
             MyVectorS(i) = MyVectorS(i - 1) + Math.Sqrt((Points(i).XH - Points(i - 1).XH) * (Points(i).XH - Points(i - 1).XH) + (Points(i).YH - Points(i - 1).YH) * (Points(i).YH - Points(i - 1).YH))
         Next
-        If NewLenght > 0.001 Then
+        If NewLenght > 0.001 AndAlso MyVectorS(NMarkers) > 0 Then
             ' Uniform scale factor. Example: a measured length of 40 and NewLenght 50 give 1.25,
             ' so a marker at 8 moves to 10. At 0.001 or below, the measured distances are used
             ' unscaled.
@@ -207,6 +207,7 @@ Public Class TrajectoryManager
             NMarkers = 0
             N = FreeFile()
             Call FileOpen(N, FileGec, OpenMode.Input)
+            Try
 
             TagDescription = ""
             Do While TagDescription <> "<VALID_MARKERS_SWEEP>"
@@ -289,7 +290,9 @@ Public Class TrajectoryManager
             ' Every restored marker has DataAcquiring True. The INVALID_INTERVALS section is not
             ' read back.
             NMarkers = K
-            FileClose(N)
+            Finally
+                FileClose(N)
+            End Try
         End If
     End Sub
     Public Sub GetLineZeroInfo(ByRef Direction As String, ByRef TCoord0 As Single, ByRef LCoord0 As Single)
@@ -353,6 +356,7 @@ Public Class TrajectoryManager
         Dim Result As Integer = 0
         GPSEnabled = True
         If NMarkers = 0 Then
+            TagCorr = Nothing
             NMarkers += 1
             Points(NMarkers).Time = TimeStamp - ReferenceTimeStamp
             ' LongTime counts units of 10 µs. Example: a relative time of 1.5 s gives 150000.
@@ -362,7 +366,7 @@ Public Class TrajectoryManager
             Points(NMarkers).YH = YH
             Points(NMarkers).ZH = ZH
             Points(NMarkers).DataAcquiring = DataAcquiring
-            Points(NMarkers).Index = NMarkers + 1
+            Points(NMarkers).Index = NMarkers
             Points(NMarkers).IdSweep = LastIdSweep
             Call UpdateLastMarker(Points(NMarkers).Time, Points(NMarkers).XH, Points(NMarkers).YH, Points(NMarkers).ZH)
         Else
