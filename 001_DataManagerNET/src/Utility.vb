@@ -174,6 +174,8 @@ Exit_Function:
         Y0 = 0
         ' With no points, 0 is returned.
         If Camp = 0 Then Exit Function
+        ' With a single point, its value is returned.
+        If Camp = 1 Then Return Y(1)
         ' X is taken as ascending. Outside its range, the value is extrapolated from the two end
         ' points.
         If X0 < X(1) Then
