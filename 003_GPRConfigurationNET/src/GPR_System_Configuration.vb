@@ -49,6 +49,7 @@ Public Class GPR_System_Configuration
 
         Encoder.InitFromObj(Configuration.Encoder)
         GPS.InitFromObj(Configuration.GPS)
+        GPSenabled = Configuration.GPSenabled
         ' ChannelsArray is derived data, so it is regrouped from the copied channels rather than
         ' copied.
         DefineChannelsArray()
@@ -217,7 +218,7 @@ Public Class GPR_System_Configuration
         Input(FileNumber, Line)
 
         Dim Index As Integer = 1
-        Do While Mid(Line, Index, 1) <> "="
+        Do While Index <= Len(Line) AndAlso Mid(Line, Index, 1) <> "="
             Index += 1
         Loop
         Dim X As Integer
@@ -341,6 +342,9 @@ Public Class GPR_SYSTEM_Encoder
         Clockwise = Encoder.Clockwise
         Xs = Encoder.Xs
         Ys = Encoder.Ys
+        Width = Encoder.Width
+        Length = Encoder.Length
+        Picture = Encoder.Picture
     End Sub
 End Class
 
