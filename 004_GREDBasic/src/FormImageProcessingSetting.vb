@@ -18,6 +18,12 @@ Public Class FormImageProcessingSetting
         CommandCancel.Text = Interpreter.Keys(1) 'Cancel
         CommandApply.Text = Interpreter.Keys(2)  'Apply
 
+        If Cell IsNot Nothing Then
+            For CellCounter = 1 To UBound(Cell)
+                If Cell(CellCounter) IsNot Nothing Then Cell(CellCounter).Dispose()
+            Next CellCounter
+        End If
+
         ReDim Cell((2 * HalfWidth + 1) * (2 * HalfWidth + 1))
 
         CellCounter = 0
@@ -42,6 +48,7 @@ Public Class FormImageProcessingSetting
         Next i
 
         ' Both buttons hide the form, which ends this modal call.
+        OK = False
         ShowDialog()
 
         If OK = True Then
