@@ -41,11 +41,11 @@ Class FormMapAnalysis
         Dim p, IdS As Long
         Dim IdSw As Integer
         Dim Single_D As Single = Bscan.DataSigma
-        For p = 1 To 63
+        For p = 0 To 63
             ' Offset 32 puts IdSweep0 and IdSample0 at bitmap cell 32, the centre of the 64x64
             ' close-up.
             IdSw = IdSweep0 + p - 32
-            For IdS = 1 To 63
+            For IdS = 0 To 63
                 Dim idsam As Integer = IdSample0 + IdS - 32
                 Dim value As Single
                 value = Bscan.Data_GetValue(IdSw, idsam)
