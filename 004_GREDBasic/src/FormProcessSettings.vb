@@ -119,10 +119,10 @@ Public Class FormProcessSettings
         For i = 1 To 256
             ComboMigrWnd.Items.Add(CStr(i))
         Next i
-        ' The list holds windows 1..256, but the index is capped at Count-2. A stored window of
-        ' 256 or more therefore shows and saves as 255. A stored 0 gives index -1 (no selection),
+        ' The list holds windows 1..256, and the index is capped at Count-1. A stored window of
+        ' 256 or more therefore shows and saves as 256. A stored 0 gives index -1 (no selection),
         ' which saves back as 0.
-        ComboMigrWnd.SelectedIndex = Math.Min(ProcessSettings.MigrationWnd - 1, ComboMigrWnd.Items.Count() - 2)
+        ComboMigrWnd.SelectedIndex = Math.Min(ProcessSettings.MigrationWnd - 1, ComboMigrWnd.Items.Count() - 1)
 
         TextHAntenna.Text = ConvDepthToNewSTND(2, ProcessSettings.HAntenna)
 
@@ -304,7 +304,7 @@ Public Class FormProcessSettings
         MyBrushGrid = New SolidBrush(Color.Blue)
 
         MyPenGrid = New Pen(Color.Black, 1)
-        e.Graphics.DrawRectangle(MyPenGrid, XLeft, 0, Me.PictureStcUD.Width - 1, Me.PictureStcUD.Height - YTop)
+        e.Graphics.DrawRectangle(MyPenGrid, XLeft, 0, Me.PictureStcUD.Width - 1 - XLeft, Me.PictureStcUD.Height - YTop)
         ' YBottom is recomputed from the picture height on every paint; at the designer size this
         ' is 297 - 50 = 247. MouseUp reads this value.
         YBottom = Me.PictureStcUD.Height - YTop
@@ -330,6 +330,7 @@ Public Class FormProcessSettings
             e.Graphics.DrawLine(MyPenGrid, MyStcUDPoints.Item(i - 1).Xp, MyStcUDPoints.Item(i - 1).Yp, MyStcUDPoints.Item(i).Xp, MyStcUDPoints.Item(i).Yp)
         Next i
 
+        MyFontGrid.Dispose()
         MyFontGrid = New Font("Microsoft Sans Serif", 8, FontStyle.Regular)
         e.Graphics.DrawString(Interpreter.Keys(68) + NEW_DEPTH_AXIS, MyFontGrid, MyBrushGrid, (PictureStcUD.Width - 1 + XLeft) / 2, YBottom + YTop / 2)
 
@@ -337,6 +338,9 @@ Public Class FormProcessSettings
         ' the point (-170, 0) lands at y = 170 along the left edge.
         e.Graphics.RotateTransform(-90)
         e.Graphics.DrawString(Interpreter.Keys(69) + Interpreter.KEY_dB, MyFontGrid, MyBrushGrid, -170, 0)
+        MyFontGrid.Dispose()
+        MyBrushGrid.Dispose()
+        MyPenGrid.Dispose()
 
     End Sub
 
