@@ -32,6 +32,7 @@ Public Class FormSetFindTopHyperbole
         CheckDepthClear.Checked = Hyperbole.ClearAfter_FilteringTheDepth
         CheckDepthFilter.Checked = Hyperbole.Enabled_FilteringTheDepth
 
+        OK = False
         ShowDialog()
         If OK Then
             Hyperbole.ClearAfter_FilteringTheAmplitude = CheckAmplitudeClear.Checked
