@@ -106,6 +106,7 @@ Public Class Geographic_Info
 
         f = FreeFile()
         FileOpen(f, FileGec, OpenMode.Input)
+        Try
         Dim Buff As String
         Do While Not EOF(f) = True
             Buff = LineInput(f)
@@ -119,7 +120,9 @@ Public Class Geographic_Info
                 Input(f, Z0_UTM)
             End If
         Loop
-        FileClose(f)
+        Finally
+            FileClose(f)
+        End Try
     End Sub
 
     Private Sub Load(ByVal InvertedDirection As Boolean)
@@ -133,6 +136,7 @@ Public Class Geographic_Info
         f = FreeFile()
 
         FileOpen(f, FileGeoX, OpenMode.Input)
+        Try
 
         Dim Buff As String
         Dim Token As Integer
@@ -183,7 +187,9 @@ Public Class Geographic_Info
                 Next
             End If
         Loop
-        FileClose(f)
+        Finally
+            FileClose(f)
+        End Try
     End Sub
 
 
