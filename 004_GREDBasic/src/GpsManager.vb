@@ -311,7 +311,7 @@ Public Class GpsManager
                 p.Altitude = GPSPoints(i).Altitude
                 p.HemisphereUtm = GPSPoints(i).HemisphereUtm
                 p.ZoneUtm = GPSPoints(i).ZoneUtm
-                If TimeStampEachSweep IsNot Nothing Then p.TimeStamp = TimeStampEachSweep(p.Idsweep)
+                p.TimeStamp = TimeStampEachSweep(p.Idsweep)
                 p.Code = 0
                 Markers.Add(p)
             End If
@@ -335,6 +335,7 @@ Public Class GpsManager
 
         Markers = New Microsoft.VisualBasic.Collection
         Markers.Clear()
+        ReDim TimeStampEachSweep(0 To MyBscan.CampX)
         If (My.Computer.FileSystem.FileExists(FileName)) Then
             FileHand = FreeFile()
             FileOpen(FileHand, FileName, OpenMode.Input)
@@ -419,8 +420,7 @@ Public Class GpsManager
     ''' </summary>
     Private Function DecodeGPSString_GPGGA(ByVal NumSubStrings As Integer, ByVal SubStrings() As String, ByRef P As SinglePoint, ByRef NumSat As Integer, ByRef PDOP As Integer) As Boolean
         Dim TimePrec, Min As Single
-        Dim lat, latMinInt, lonWE, lonMinInt, FlagGnss As Integer
-        Dim latDec, lonDec As Long
+        Dim lat, lonWE, FlagGnss As Integer
         Dim latmin, lonmin As Double
         Dim NS, EW As String
         DecodeGPSString_GPGGA = False
@@ -438,20 +438,16 @@ Public Class GpsManager
                         Dim Sec As Double = Val(Mid((SubStrings(2)), 5))
                         P.TimeStamp = TimePrec * 3600 + Min * 60 + Sec
                         P.Valid = True
-                        ' Latitude is degrees from characters 1–2, whole minutes from 3–4, and
-                        ' characters 6–11 as millionths of a minute. So "4530.250000" gives 45°
+                        ' Latitude is degrees from characters 1–2 and minutes, with their
+                        ' fraction, from character 3 on. So "4530.250000" gives 45°
                         ' 30.25′. Longitude uses the same layout with three degree digits.
                         lat = Mid((SubStrings(3)), 1, 2)
-                        latMinInt = Mid((SubStrings(3)), 3, 2)
-                        latDec = Mid((SubStrings(3)), 6, 6)
-                        latmin = latMinInt + latDec / 1000000
+                        latmin = Val(Mid((SubStrings(3)), 3))
                         ' The sign rides on the degrees, so it is lost when the degrees are 0. The
                         ' two lines after the conversion reapply it in that case.
                         If UCase(NS) = "S" Then lat = 0 - lat
                         lonWE = Mid((SubStrings(5)), 1, 3)
-                        lonMinInt = Mid((SubStrings(5)), 4, 2)
-                        lonDec = Mid((SubStrings(5)), 7, 6)
-                        lonmin = lonMinInt + lonDec / 1000000
+                        lonmin = Val(Mid((SubStrings(5)), 4))
                         If UCase(EW) = "W" Then lonWE = 0 - lonWE
                         DecodeGPSString_GPGGA = (GeoConv_GGA_To_Geodetic_Deg(lat, latmin, lonWE, lonmin, P.Latitude, P.Longitude) = 0)
                         If EW = "W" And lonWE = 0 Then P.Longitude = -P.Longitude
