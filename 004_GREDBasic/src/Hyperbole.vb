@@ -246,7 +246,7 @@ Public Class Hyperbole
         For i = 1 To Points.Count
             ' Sum of the signs, so the majority polarity decides. With a tie the sum is 0 and no
             ' point is rejected.
-            Coefficent += Points(i).value / Abs(Points(i).Value)
+            If Points(i).Value <> 0 Then Coefficent += Points(i).value / Abs(Points(i).Value)
         Next
 
         For i = Points.Count To 1 Step -1
@@ -321,6 +321,8 @@ Public Class Hyperbole
         Next
     End Sub
     Private Sub AverageTop(ByRef IdSweep As Integer, ByRef IDSample As Integer)
+        Dim OldSweep As Integer = IdSweep
+        Dim OldSample As Integer = IDSample
         IdSweep = 0
         IDSample = 0
         Dim Count As Integer = 0
@@ -333,8 +335,13 @@ Public Class Hyperbole
             End If
         Next
 
-        ' Integer fields: the quotient is rounded to the nearest cell. With no valid point both
-        ' coordinates become 0.
+        ' Integer fields: the quotient is rounded to the nearest cell. With no valid point the
+        ' previous apex is kept.
+        If Count = 0 Then
+            IdSweep = OldSweep
+            IDSample = OldSample
+            Return
+        End If
         IdSweep /= Max(Count, 1)
         IDSample /= Max(Count, 1)
     End Sub
