@@ -147,14 +147,15 @@ Public Class DXIScan
         ' This is the offset of the first sweep record: 282 header bytes, plus 14 bytes per CH
         ' record and 130 per PR record. WriteFileScan later fills this reserved prefix. Two
         ' channels and no steps give 310.
+        If Processing_Steps IsNot Nothing Then ProcessingSteps = Processing_Steps
         CurrentRec = 282 + SystemConfig.Channels.Count * 14 + ProcessingSteps.Count * 130
 
         SWeepCounter = 0
 
-        ' The buffer is sized for MaxSweep records using channel 0's sample count. For 512 samples
-        ' at 2 bytes that is 32000 * (12 + 1024) bytes plus the header. It holds MaxSweep records
-        ' only if no channel has more samples than channel 0.
-        ReDim DataBytes(CurrentRec + MaxSweep * (12 + SystemConfig.Channels(0).NSamples * SingleDataBytes))
+        ' The buffer is sized for MaxSweep records using the largest channel sample count. For 512
+        ' samples at 2 bytes that is 32000 * (12 + 1024) bytes plus the header. It holds MaxSweep
+        ' records of any channel.
+        ReDim DataBytes(CurrentRec + MaxSweep * (12 + MaxChannelSamples() * SingleDataBytes))
         For i = 0 To SystemConfig.Channels.Count - 1
             Cid = SystemConfig.Channels(i).Id
             Channels(Cid) = New DXIChannel
@@ -184,11 +185,12 @@ Public Class DXIScan
         MissionPath = Mission_Path
         IdSwath = PreviousScan.IdSwath
         IDScan = PreviousScan.IDScan + 1
+        If Processing_Steps IsNot Nothing Then ProcessingSteps = Processing_Steps
         CurrentRec = 282 + SystemConfig.Channels.Count * 14 + ProcessingSteps.Count * 130
 
         SWeepCounter = 0
 
-        ReDim DataBytes(CurrentRec + MaxSweep * (12 + SystemConfig.Channels(0).NSamples * SingleDataBytes))
+        ReDim DataBytes(CurrentRec + MaxSweep * (12 + MaxChannelSamples() * SingleDataBytes))
         For i = 0 To SystemConfig.Channels.Count - 1
             Cid = SystemConfig.Channels(i).Id
             Channels(Cid) = New DXIChannel
@@ -201,6 +203,14 @@ Public Class DXIScan
         Next
 
     End Sub
+
+    Private Function MaxChannelSamples() As Integer
+        Dim m As Integer = 0
+        For k As Integer = 0 To SystemConfig.Channels.Count - 1
+            m = Max(m, CInt(SystemConfig.Channels(k).NSamples))
+        Next
+        Return m
+    End Function
 
     ''' <summary>
     ''' Load Scan from file
@@ -271,6 +281,7 @@ Public Class DXIScan
         Dim ByteStr() As Byte
         FileName = File_Name
         FileData = File.OpenRead(FileName)
+        Try
 
         ReDim ByteStr(281)
         For i = 0 To 281
@@ -356,7 +367,9 @@ Public Class DXIScan
         ' StartDataRec = 308 and the first record is at 310 = 282 + 2 * 14.
         StartDataRec = SizeStepStr + 281
         CurrentRec = StartDataRec + 2
-        FileData.Close()
+        Finally
+            FileData.Close()
+        End Try
     End Sub
 
     ''' <summary>
@@ -523,7 +536,7 @@ Public Class DXIScan
             ' Only this branch appends: it writes after the first CampX time stamps and raises
             ' CampX by the number of sweeps read. The three-step branch writes from index 1 and
             ' leaves CampX unchanged.
-            IdOffset = CampX
+            IdOffset = CampX * Channels(IdChannel).MyConfig.NSamples
             For Camp = 1 To Ne
                 TimeStamp(Camp + CampX) = Channels(IdChannel).TimeStamp(Camp) - ReferenceRadarTimeStamp
                 GetData(IdChannel, Camp, 1, Channels(IdChannel).MyConfig.NSamples, 0, J2Buffer)
@@ -563,6 +576,7 @@ Public Class DXIScan
         temps = MissionPath & "\markers.dat"
         If My.Computer.FileSystem.FileExists(temps) Then
             FileOpen(HDFileNum, temps, OpenMode.Input)
+            Try
 
             Do Until EOF(HDFileNum)
                 temps = (LineInput(HDFileNum))
@@ -622,7 +636,9 @@ Public Class DXIScan
                     Next
                 End If
             Loop
-            FileClose(HDFileNum)
+            Finally
+                FileClose(HDFileNum)
+            End Try
         End If
 
     End Sub
@@ -656,9 +672,9 @@ Public Class DXIScan
         ' This moves the shared CurrentRec to this sweep's record, so calling GetData between
         ' GetSweepIndex calls loses the sequential position. Call ResetGetSweep before resuming.
         CurrentRec = Channels(IdChannel).NRec(IdSweep)
-        ' The check requires 16 bytes beyond the requested samples, which is 4 more than the
-        ' 12-byte record header.
-        If CurrentRec < Length - 16 - (IdSample2 - IdSample1 + 1) * SingleDataBytes Then
+        ' The check requires the 12-byte record header and all samples up to IdSample2 to lie
+        ' inside the buffer.
+        If CurrentRec <= Length - 12 - IdSample2 * SingleDataBytes Then
             GetData = 1
             ' This skips the record header and the samples before IdSample1.
             CurrentRec += 12 + (IdSample1 - 1) * SingleDataBytes
@@ -740,7 +756,6 @@ Public Class DXIScan
         ' Only the first two bytes of "D" & Code are stored, so Code must be a single digit. "D1"
         ' is read back as interpolated.
         BytesStr = Encoding.Default.GetBytes("D" & Code)
-        IdSweepMax(IdChannel) += 1
         ' BitConverter gives four bytes for an Integer. Only the low two bytes (little-endian) are
         ' stored, matching the Int16 read in GetSweepIndex.
         IdChannelBytes = BitConverter.GetBytes(IdChannel)
@@ -893,7 +908,7 @@ Public Class DXIScan
             DataBytes(TempPP + 1) = SweepData(0)
             DataBytes(TempPP + 2) = SweepData(1)
             For j = 1 To 128
-                If j < Len(ProcessingSteps(idC)) Then
+                If j <= Len(ProcessingSteps(idC)) Then
                     SweepData = Encoding.Default.GetBytes(Mid(CStr(ProcessingSteps(idC)), j, 1))
                     DataBytes(TempPP + 2 + j) = SweepData(0)
                 Else
