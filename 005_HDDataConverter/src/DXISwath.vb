@@ -99,7 +99,7 @@ Public Class DXISwath
         MissionPath = Mission_Path
         ' Mid(10000 + IdSwath, 2) pads to four digits, so swath 7 gives "0007".
         Dim PosFile As String = MissionPath & "\Swath_" & Mid(10000 + IdSwath, 2) & ".pos"
-        TrajectoryManager.RestoreFromFile(SystemConfig, PosFile)
+        TrajectoryManager.RestoreFromFile(System_Config, PosFile)
 
         Dim ScanList As ObjectModel.ReadOnlyCollection(Of String)
         ScanList = My.Computer.FileSystem.GetFiles(Mission_Path, FileIO.SearchOption.SearchTopLevelOnly, Prefix & "*.Scan")
@@ -527,6 +527,10 @@ Public Class DXISwath
             GpsInfo.Init(MissionPath, IdSwath)
             If GpsInfo.Enabled Then
                 OptimizeStepsForHiModWithGPS(TotalStationEnabled, NSample, XCell, NStep, XMinArray, XMaxArray)
+                For IdStep = 1 To NStep
+                    IdSweep1(IdStep) = CInt((XMinArray(IdStep) - XMin) / XCell) + 1
+                    IdSweep2(IdStep) = CInt((XMaxArray(IdStep) - XMin) / XCell) + 1
+                Next
             End If
             ' GpsOk is True when GPS is disabled. It is passed on as InternalPositioning, which
             ' narrows MakeGec's window to 0.001.
@@ -567,9 +571,9 @@ Public Class DXISwath
                         Dim IdM, IdM0 As Integer
 
                         ' IdSweep2(0) is 0, so step 1 reads from the start of the buffer.
-                        IdM0 = IdSweep2(IdStep - 1) * NSample
-                        ReDim Values(NSample0 * NSample)
-                        ConvInt2ToReal(NSample0 * NSample, JBuffer(1 + IdM0), Values(1))
+                        IdM0 = IdSweep2(IdStep - 1) * Ntrace
+                        ReDim Values(NSample0 * Ntrace)
+                        ConvInt2ToReal(NSample0 * Ntrace, JBuffer(1 + IdM0), Values(1))
 
                         For TraceNo As Integer = 1 To NSample0
                             IdM = TraceNo + IdSweep2(IdStep - 1)
@@ -688,6 +692,10 @@ Public Class DXISwath
             ElseIf GpsInfo.Enabled Then
                 OptimizeStepsForHiModWithGPS(TotalStationEnabled, CampX1(1), XCell, NStep, XMinArray, XMaxArray)
             End If
+            For IdStep = 1 To NStep
+                IdSweep1(IdStep) = CInt((XMinArray(IdStep) - XMin) / XCell) + 1
+                IdSweep2(IdStep) = CInt((XMaxArray(IdStep) - XMin) / XCell) + 1
+            Next
             PpsEnabled = GpsInfo.PPSEnabled
             GpsOk = Not GpsInfo.Enabled
             GpsInfo = Nothing
@@ -1371,6 +1379,7 @@ Public Class DXISwath
             X1(i) = XMin(i)
             X2(i) = XMax(i)
         Next
+        X1(NStep) = XMin(NStep)
 
     End Sub
 
@@ -1425,6 +1434,7 @@ Public Class DXISwath
         Dim GpsInfo As New GPSData
         GpsInfo.Init(MissionPath, IdSwath)
         FileOpen(NFileIn, GpsInfo.FileNmea, OpenMode.Input, OpenAccess.Default)
+        Try
         Do Until EOF(NFileIn)
             GPSString = LineInput(NFileIn)
             Dim MyMarker As New Marker
@@ -1440,7 +1450,9 @@ Public Class DXISwath
                 MyMarker.Xs = TS_Markers.Item(TS_Markers.Count - 1).Xs + DeltaX
             End If
         Loop
-        FileClose(NFileIn)
+        Finally
+            FileClose(NFileIn)
+        End Try
 
 
         'Search, for every step, the markers nearest to the X start and Y end of step
@@ -1451,6 +1463,7 @@ Public Class DXISwath
 
         ' Path length per trace: 100 over 2000 traces gives 0.05.
         DLe = TS_Markers.Item(TS_Markers.Count).Xs / CampX
+        Xmin0 = X1(1)
         For IG = 1 To NStep
             Dt_Marker1 = 0
             Dt_MarkerN1 = 0
@@ -1480,8 +1493,8 @@ Public Class DXISwath
             ' Line number in FileNmea of the marker that closes this step.
             Id_TS_Markers(ig) = idm1
 
-            X1(Ig) = (IdMin - 1) * XCell + X1(1)
-            X2(Ig) = (IdML - 1) * XCell + X1(1)
+            X1(Ig) = (IdMin - 1) * XCell + Xmin0
+            X2(Ig) = (IdML - 1) * XCell + Xmin0
             iend = (X2(Ig) - X1(Ig)) / XCell
         Next
 
@@ -1542,6 +1555,7 @@ Public Class DXISwath
         Dim GpsInfo As New GPSData
         GpsInfo.Init(MissionPath, IdSwath)
         FileOpen(NFileIn, GpsInfo.FileNmea, OpenMode.Input, OpenAccess.Default)
+        Try
         Do Until EOF(NFileIn)
             GPSString = LineInput(NFileIn)
             Dim MyMarker As New Marker
@@ -1555,7 +1569,9 @@ Public Class DXISwath
                 MyMarker.Xs = TS_Markers.Item(TS_Markers.Count - 1).Xs + DeltaX
             End If
         Loop
-        FileClose(NFileIn)
+        Finally
+            FileClose(NFileIn)
+        End Try
 
 
         For i = 1 To TS_Markers.Count
@@ -2226,6 +2242,7 @@ Public Class DXISwath
             Dim TimeGps As Double
             Dim InString As String = ""
             Dim FileGps As String = Mid(FileSection, 1, Len(FileSection) - 2) & "gps"
+            ConvertedFiles.Add(FileGps)
             Dim NFileIn As Integer = FreeFile()
             Dim NFileOut As Integer = NFileIn + 1
 
@@ -2287,6 +2304,7 @@ Public Class DXISwath
             Dim NLines As Integer = 0
             Dim InString As String = ""
             Dim FileGps As String = Mid(FileSection, 1, Len(FileSection) - 2) & "gps"
+            ConvertedFiles.Add(FileGps)
             Dim NFileIn As Integer = FreeFile()
             Dim NFileOut As Integer = NFileIn + 1
 
@@ -2416,7 +2434,7 @@ Public Class DXISwath
             nscan(IdCh) = 0
             ' The cell ratio is rounded. A channel with twice channel 0's cell gives 2 and gets a
             ' row on every second trace.
-            directcounter(IdCh) = SystemConfig.Channels.Item(IdCh - 1).Xcell / SystemConfig.Channels.Item(0).Xcell
+            directcounter(IdCh) = Math.Max(1, CInt(SystemConfig.Channels.Item(IdCh - 1).Xcell / SystemConfig.Channels.Item(0).Xcell))
         Next
 
         For i = 1 To CampX
