@@ -133,6 +133,7 @@ Module DecodeGpsString
                 Loop
 
                 Nsat = Mid(Str, I1, I - I1)
+                Num_Sat = CInt(Val(Nsat))
                 I = I + 1
                 I1 = I
 
