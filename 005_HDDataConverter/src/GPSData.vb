@@ -45,6 +45,7 @@ Friend Class GPSData
             FileOpen(FreeFileHandle, FileNmea, OpenMode.Input)
             Camp = 0
 
+            Try
             Do While Not EOF(FreeFileHandle)
 
                 Camp = Camp + 1
@@ -57,7 +58,9 @@ Friend Class GPSData
                     Camp = Camp - 1
                 End If
             Loop
+            Finally
             FileClose(FreeFileHandle)
+            End Try
 
         Else
             FileNmea = ""
@@ -69,7 +72,7 @@ Friend Class GPSData
     End Sub
     ''' <summary>
     ''' Returns seconds of day from the hhmmss.ss time in TStr(2), e.g. 123519.50 gives 45319.5; -1
-    ''' unless the line starts with "$" and has exactly one "*".
+    ''' unless the line starts with "$", has exactly one "*" and has a numeric time.
     ''' </summary>
     Private Function GetTimeStamp(ByVal GpsStr As String) As Double
         Dim I As Integer
@@ -90,7 +93,11 @@ Friend Class GPSData
         Else
             ReDim TStr(0)
             GRED_Basic.Utility.ParserString(GpsStr, ",", ParserIndex, TStr)
-            GTime = (CInt(Mid(TStr(2), 1, 2)) * 3600 + CInt(Mid(TStr(2), 3, 2)) * 60) + Val(Mid(TStr(2), 5))
+            If IsNumeric(TStr(2)) Then
+                GTime = (CInt(Mid(TStr(2), 1, 2)) * 3600 + CInt(Mid(TStr(2), 3, 2)) * 60) + Val(Mid(TStr(2), 5))
+            Else
+                GTime = -1
+            End If
         End If
         Return GTime
 
@@ -115,7 +122,9 @@ Friend Class GPSData
             P2 = Math.Abs(Time_Stamp - TimeStamp(I))
         Loop
 
-        I = Math.Max((I - 1), 1)
+        If P2 >= P1 Then
+            I = Math.Max((I - 1), 1)
+        End If
         GpsLine = GpsStr(I)
         Return GpsLine
     End Function
