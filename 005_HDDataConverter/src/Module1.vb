@@ -65,19 +65,19 @@ Friend Module Module1
 
         Dim SComand As String
         Dim Camp As Integer = 1
-        Do While Camp < SLen
-            Do While Mid(LC, Camp, 1) = Separator And Camp < SLen
+        Do While Camp <= SLen
+            Do While Mid(LC, Camp, 1) = Separator And Camp <= SLen
                 Camp = Camp + 1
             Loop
             LC = Mid(LC, Camp)
             Camp = 1
 
-            Do While Mid(LC, Camp, 1) <> Separator And Camp < SLen
+            Do While Mid(LC, Camp, 1) <> Separator And Camp <= Len(LC)
 
                 Camp = Camp + 1
             Loop
             SComand = Mid(LC, 1, Camp - 1)
-            Commands.Add(SComand)
+            If Camp > 1 Then Commands.Add(SComand)
 
             LC = Mid(LC, Camp)
             SLen = Len(LC)
@@ -140,7 +140,7 @@ Friend Module Module1
                 Loop
                 If Mid(StrLine, 1, 21) = "<PropagationVelocity>" Then
                     I = 22
-                    Do While Mid(StrLine, I, 1) <> "<"
+                    Do While Mid(StrLine, I, 1) <> "<" And I <= Len(StrLine)
                         I = I + 1
                     Loop
                     ' Val gives 0 for text that is not a number.
