@@ -161,6 +161,9 @@ Public Class ConverterTests
     <Fact>
     Public Sub ConvertsStreamEmWithGpsLog()
         Dim Mission As String = NewMission("STREAM EM 2CH", True)
+        ' A receiver logs sentences with an empty time until its first fix.
+        Dim Log As String = Path.Combine(Path.GetDirectoryName(Mission), "GPSLog_Scan_1.nmea")
+        File.WriteAllLines(Log, {"$GPGGA,,,,,,0,00,,,M,,M,,*66"}.Concat(File.ReadAllLines(Log)))
         Convert()
         Dim Output As String = Path.Combine(Mission, "GRED_HD")
         Assert.Equal(Expected("DT"), Names(Output, "*.DT"))

@@ -44,7 +44,7 @@ Public Class GredGeographyTests
             W.Markers.Add(New SinglePoint With {.IdSWeep = Sweep, .Code = 7})
         Next
         W.File_WriteReductedFile(DT, 1)
-        File.WriteAllLines(Path.Combine(Folder, "LM010001.gps"), {Gga(0, "00.000000"), "$GPVTG,0,T,,M,0,N,0,K*00", Gga(1, "00.010000"), Gga(2, "00.020000")})
+        File.WriteAllLines(Path.Combine(Folder, "LM010001.gps"), {Gga(0, "00.000000"), "$GPVTG,0,T,,M,0,N,0,K*00", Gga(1, "00.010000"), Gga(2, "00.0200")})
 
         Dim B As New BScan_Basic_Functions
         B.Init(Folder)
@@ -61,8 +61,10 @@ Public Class GredGeographyTests
         Assert.Equal(147.0, First.Altitude, 3)
         ' No Info file: no timestamps.
         Assert.Equal(0.0, First.TimeStamp)
-        ' 0.01' of latitude further north on each fix (about 18.5 m).
+        ' 0.01' of latitude further north on each fix (about 18.5 m), also from a fix whose minutes
+        ' carry four decimals.
         Assert.InRange(CDbl(Markers(3).YUTM) - First.YUTM, 18.4, 18.6)
+        Assert.InRange(CDbl(Markers(4).YUTM) - First.YUTM, 36.9, 37.1)
 
         ' Inverted, the profile shows sweep 16 first: the first fix moves with it to sweep 16.
         File.AppendAllLines(Path.Combine(Folder, "LM010001.HDR_DT"), {"<INVERTED_DIRECTION>"})
