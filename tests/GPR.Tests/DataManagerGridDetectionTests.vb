@@ -4,8 +4,8 @@ Imports Xunit
 Imports DataManagerNET
 
 ''' <summary>
-''' DataManager jobs 7-10 (issue 9): trajectory and grid, processing parameters, velocity and
-''' hyperbola, automatic detection. Each test records its own small synthetic swath.
+''' DataManager's trajectory and grid, processing parameters, velocity and hyperbola, and
+''' automatic detection. Each test records its own small synthetic swath.
 ''' </summary>
 Public Class DataManagerGridDetectionTests
 
