@@ -262,7 +262,7 @@ Public Class FormConverter
                 ' second conversion. CommandExit stays enabled and ends the process at once.
                 Application.DoEvents()
                 FillSWathList()
-                Module1.Reset()
+                MissionData.Reset()
                 If CheckBox2.Checked Then
                     ' With processed data selected there are three passes (DT, D20, D21), each
                     ' advancing the bar once per swath.
@@ -285,7 +285,7 @@ Public Class FormConverter
                 Next
 
                 If CheckBox2.Checked Then
-                    Module1.Reset()
+                    MissionData.Reset()
                     For mySwathCounter = 1 To SWaths.Count
                         ProgressBar2.Value = ProgressBar2.Value + 1
                         Application.DoEvents()
@@ -296,7 +296,7 @@ Public Class FormConverter
                 End If
 
                 If CheckBox2.Checked Then
-                    Module1.Reset()
+                    MissionData.Reset()
                     For mySwathCounter = 1 To SWaths.Count
                         ProgressBar2.Value = ProgressBar2.Value + 1
                         Application.DoEvents()

@@ -102,7 +102,7 @@ Public Class ConverterTests
 
     <Fact>
     Public Sub GgaLineGivesUtmOfKnownPlace()
-        Module1.ApplicationPath = NewTempFolder()
+        MissionData.ApplicationPath = NewTempFolder()
         Dim Lat, Lon, E, N, Alt As Double
         Dim Zone, Hemi, NSat As Integer
         Dim PDop As Single

@@ -1,7 +1,7 @@
 Imports Microsoft.VisualBasic
 Imports System.IO
 
-Friend Module Module1
+Friend Module MissionData
 
     Public ApplicationPath As String
     Public MissionPath As String
