@@ -319,7 +319,7 @@ Friend Class Detection_Track
         IdX(NPoints) = IdX(NPoints - 1) + DeltaX(DeltaIndex)
         IdY(NPoints) = IndexY
 
-        Score = CByte(Math.Min(CInt(Score) + ByteValue, CInt(Byte.MaxValue)))
+        Score = CByte(Math.Min(CInt(Score) + ByteValue, Byte.MaxValue))
         MaxIndexX = Math.Max(IdX(NPoints), MaxIndexX)
         Mustcontinue = True
 

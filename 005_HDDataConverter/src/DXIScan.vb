@@ -207,7 +207,7 @@ Public Class DXIScan
     Private Function MaxChannelSamples() As Integer
         Dim m As Integer = 0
         For k As Integer = 0 To SystemConfig.Channels.Count - 1
-            m = Max(m, CInt(SystemConfig.Channels(k).NSamples))
+            m = Max(m, SystemConfig.Channels(k).NSamples)
         Next
         Return m
     End Function
