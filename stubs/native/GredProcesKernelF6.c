@@ -47,8 +47,8 @@ static double leg_time(double d, double z, double h, double vs)
  * ax/cy: Rx - Tx separation along / across the profile; antennas centred on the trace. */
 static double path_time(double x, double z, double ax, double cy, double h, double vs)
 {
-    double dt = hypot(x + ax / 2.0, cy / 2.0), dr = hypot(x - ax / 2.0, cy / 2.0);
-    return leg_time(dt, z, h, vs) + leg_time(dr, z, h, vs);
+    double d_tx = hypot(x + ax / 2.0, cy / 2.0), d_rx = hypot(x - ax / 2.0, cy / 2.0);
+    return leg_time(d_tx, z, h, vs) + leg_time(d_rx, z, h, vs);
 }
 
 void ComputeMask(int32_t *Wnd, int32_t *IdxY0, int32_t *CampY, float *DBistatic, float *PropVel,

@@ -70,7 +70,7 @@ Public Module MissionSupport
         Return "$" & Body & "*" & Sum.ToString("X2")
     End Function
 
-    ''' <summary>The configuration XML (PROJECT.md layout) of a system made like NewConfiguration.</summary>
+    ''' <summary>The configuration XML (the README's layout) of a system made like NewConfiguration.</summary>
     Public Sub WriteConfigurationXml(ByVal FileName As String, ByVal Name As String, Optional ByVal NChannels As Integer = 2,
                                      Optional ByVal NSamples As Integer = 128)
         Dim Lines As New List(Of String)
