@@ -123,10 +123,10 @@ Public Class ProcessSettings
         ' set above are used unchanged.
         If My.Computer.FileSystem.FileExists(".\" & CommandFileName) Then
 
-            Dim Freq_MHz_C As String = "HH"
-            Dim FreqLow_MHz_C As Integer
-            Dim FreqHigh_MHz_C As Integer
-            Dim FreqStep_MHz_C As Integer
+            Dim ThresholdPolarization As String = "HH"
+            Dim Antenna_MHz_C As Integer
+            Dim FirHigh_MHz_C As Integer
+            Dim FirLow_MHz_C As Integer
 
             Dim Index As Integer = FreeFile()
             FileOpen(Index, CommandFileName, OpenMode.Input)
@@ -190,9 +190,9 @@ Public Class ProcessSettings
 
                         Dim buf As Single
                         Input(Index, buf)
-                        ' Freq_MHz_C always holds "HH", so this value is applied only for HH
-                        ' polarization.
-                        If Freq_MHz_C = Polarization Then
+                        ' ThresholdPolarization always holds "HH", so this value is applied only
+                        ' for HH polarization.
+                        If ThresholdPolarization = Polarization Then
                             ExtimateThresholdCamp = CInt(buf)
                         End If
 
@@ -200,15 +200,15 @@ Public Class ProcessSettings
 
                         ' The three values are the antenna frequency, then FirYFreqMin and
                         ' FirYFreqMax, all in MHz.
-                        Input(Index, FreqLow_MHz_C)
-                        Input(Index, FreqStep_MHz_C)
-                        Input(Index, FreqHigh_MHz_C)
+                        Input(Index, Antenna_MHz_C)
+                        Input(Index, FirLow_MHz_C)
+                        Input(Index, FirHigh_MHz_C)
 
                         ' A match needs the antenna frequency within 50 MHz. For example, 580
                         ' matches 600. Later matching entries override earlier ones.
-                        If Math.Abs(FreqLow_MHz_C - Freq_MHz) < 50 Then 'trovato il valore richiesto
-                            FirYFreqMin = CSng(FreqStep_MHz_C * 1000000.0)
-                            FirYFreqMax = CSng(FreqHigh_MHz_C * 1000000.0)
+                        If Math.Abs(Antenna_MHz_C - Freq_MHz) < 50 Then 'trovato il valore richiesto
+                            FirYFreqMin = CSng(FirLow_MHz_C * 1000000.0)
+                            FirYFreqMax = CSng(FirHigh_MHz_C * 1000000.0)
                         End If
 
                 End Select
