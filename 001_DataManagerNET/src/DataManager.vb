@@ -1012,12 +1012,12 @@ Public Class DataManager
 
     Private Sub ReloadThisFile(ByVal IdSwath As Integer, ByVal FileName As String)
         Dim NBytes As Long = 0
-        Dim Detected As Boolean
+        Dim Interpolated As Boolean
         Dim Code As Integer
         Dim IdChannel As Integer
         Dim WheelStepCounter As Integer
         Dim ClockCounter As Integer
-        Dim Path As String = ""
+        Dim SweepCode As String = ""
         ' Sized from the first channel's sample count, so every channel's sweeps must fit in it.
         Dim J2Buffer(MySystemConfig.Channels.Item(0).NSamples) As Short
         Dim MyHeader As New DXI_In
@@ -1029,8 +1029,8 @@ Public Class DataManager
             ' GetSweep returns the bytes still to read, and the loop ends when it reaches 0.
             ' Sweeps with channel ids outside 1 to Count are skipped.
             Do While NBytes > 0
-                NBytes = MyHeader.GetSweep(NBytes, Path, Detected, IdChannel, ClockCounter, WheelStepCounter, J2Buffer)
-                Code = IIf(Detected, 2, 0)
+                NBytes = MyHeader.GetSweep(NBytes, SweepCode, Interpolated, IdChannel, ClockCounter, WheelStepCounter, J2Buffer)
+                Code = IIf(Interpolated, 2, 0)
                 If IdChannel > 0 And IdChannel <= MySystemConfig.Channels.Count Then
                     Call Me.AddSweep(IdChannel, Code, ClockCounter, WheelStepCounter, J2Buffer)
                 End If
