@@ -104,7 +104,7 @@ Friend Class Detection_Track
 
     Static MinPoints As Integer = 0
     Static i0Max As Integer = 0
-    Static Max_Point_Width As Byte = 0
+    Static MinScore As Byte = 0
 
     Dim i As Integer
     Dim i0 As Integer
@@ -129,7 +129,7 @@ Friend Class Detection_Track
       i0Max = MyDetectionLayer.CampY - MinPoints
       ' A track is accepted only when its Score reaches twice MinPoints. For example, MinPoints 3
       ' needs a Score of at least 6.
-      Max_Point_Width = MinPoints * 2
+      MinScore = MinPoints * 2
 
     End If
 
@@ -176,7 +176,7 @@ Friend Class Detection_Track
 
     End If
 
-    If Score >= Max_Point_Width Then
+    If Score >= MinScore Then
 
       'We have found the point.
       Status = 2
