@@ -79,7 +79,7 @@ Friend Class Swath
             J = CInt(3700 / MySystemConfig.Channels.Item(0).Xcell)
         End If
 
-        Dim TimeStampVect As New Collection
+        Dim ProcessingSteps As New Collection
         Dim IndexChannel As Integer
         ' Each channel gets its own time stamp buffer, sized by ComputeTimeStampLength.
         For IndexChannel = 0 To MySystemConfig.Channels.Count - 1
@@ -96,25 +96,25 @@ Friend Class Swath
         MyData(1).MyDataType = 1
         ' The labels are added after each Init, so the collection holds 0, 1, 2 and 3 entries when
         ' data types 1, 2, 3 and 4 are initialised.
-        MyData(1).Init(MySystemConfig, 8096, ZonePath, TimeStampVect, Me)
-        TimeStampVect.Add("STANDARD PROCESS", Nothing, Nothing, Nothing)
+        MyData(1).Init(MySystemConfig, 8096, ZonePath, ProcessingSteps, Me)
+        ProcessingSteps.Add("STANDARD PROCESS", Nothing, Nothing, Nothing)
 
         MyData(2) = Nothing
         MyData(2) = New DXI_Swath
         MyData(2).MyDataType = 2
-        MyData(2).Init(MySystemConfig, 8096, ZonePath, TimeStampVect, Me)
-        TimeStampVect.Add("MIGRATION", Nothing, Nothing, Nothing)
+        MyData(2).Init(MySystemConfig, 8096, ZonePath, ProcessingSteps, Me)
+        ProcessingSteps.Add("MIGRATION", Nothing, Nothing, Nothing)
 
         MyData(3) = Nothing
         MyData(3) = New DXI_Swath
         MyData(3).MyDataType = 3
-        MyData(3).Init(MySystemConfig, 8096, ZonePath, TimeStampVect, Me)
-        TimeStampVect.Add("DETECTION", Nothing, Nothing, Nothing)
+        MyData(3).Init(MySystemConfig, 8096, ZonePath, ProcessingSteps, Me)
+        ProcessingSteps.Add("DETECTION", Nothing, Nothing, Nothing)
 
         MyData(4) = Nothing
         MyData(4) = New DXI_Swath
         MyData(4).MyDataType = 4
-        MyData(4).Init(MySystemConfig, NumLayersForDetection(1), ZonePath, TimeStampVect, Me)
+        MyData(4).Init(MySystemConfig, NumLayersForDetection(1), ZonePath, ProcessingSteps, Me)
 
     End Sub
 
