@@ -360,21 +360,6 @@ Friend Class ACQ_Scan
             BScans(idch).InitMemory(CalcMode)
         Next idch
 
-        Dim Collection1 As Collection = New Collection()
-        Dim NampY() As Integer
-        Dim Nidch() As Integer
-        Dim NLayarForDetection() As Integer
-
-        ReDim NampY(NBscans)
-        ReDim Nidch(NBscans)
-        ReDim NLayarForDetection(NBscans)
-
-        For idch = 1 To NBscans
-            NampY(idch) = BScans(idch).CampY
-            Nidch(idch) = BScans(idch).IdChannel
-            NLayarForDetection(idch) = MyVar.NumLayersForDetection(BScans(idch).IdChannel)
-        Next idch
-
         SweepCh1Counter = 0
 
         Return ret
