@@ -1046,7 +1046,7 @@ Class ACQ_Channel
                 RawSweep1.Process_ClearY(True)
                 RawSweep1.Process_FIR(ProcessSettings.FirYFreqMin, _
                                       ProcessSettings.FirYFreqMax, True)
-                TestStatus = 10
+                TestStatus = Error_Data
                 Dim POverThreshold As Boolean = False
                 Dim NLessThreshold2 As Boolean = False
                 Dim NOverThreshold As Boolean = False
@@ -1063,10 +1063,10 @@ Class ACQ_Channel
                     Next
                 End With
                 If (POverThreshold And NLessThreshold2) Or (NOverThreshold And PLessThreshold2) Then
-                    TestStatus = 0
+                    TestStatus = NO_Error
                 End If
                 Dim IdChan As Integer = IdChannel
-                If TestStatus = 10 Then
+                If TestStatus = Error_Data Then
                     'controllo sul secondo sweep
                     POverThreshold = False
                     NLessThreshold2 = False
@@ -1080,28 +1080,28 @@ Class ACQ_Channel
                             If .StndProcessedData(i) > Threshold2 Then PLessThreshold2 = True
                         Next
                     End With
-                    If (POverThreshold And NLessThreshold2) Or (NOverThreshold And PLessThreshold2) Then TestStatus = 0
+                    If (POverThreshold And NLessThreshold2) Or (NOverThreshold And PLessThreshold2) Then TestStatus = NO_Error
                 End If
 
                 ' *************************************
-                If TestStatus = 0 Then
+                If TestStatus = NO_Error Then
                     ' Equal time stamps across the loop mean the clock did not advance.
                     If Math.Abs(SelectedSweep.TimeStamp - Sweep.TimeStamp) < 0.00001 Then
-                        TestStatus = 30
+                        TestStatus = Error_TimeStamp
                     End If
                 End If
 
                 ' *************************************
-                If TestStatus = 0 Then
+                If TestStatus = NO_Error Then
                     ' Equal wheel counts across the loop mean there was no movement.
                     If Math.Abs(SelectedSweep.WheelCounter - Sweep.WheelCounter) < 1 Then
-                        TestStatus = 40
+                        TestStatus = Error_WheelCounter
                     End If
                 End If
             End If
             DiagnosticTest = TestStatus
         Catch
-            DiagnosticTest = 10
+            DiagnosticTest = Error_Data
         End Try
         If DiagnosticTest > 0 Then Valid = False
     End Function
