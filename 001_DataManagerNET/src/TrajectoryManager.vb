@@ -195,9 +195,9 @@ Public Class TrajectoryManager
         Dim N As Integer, TagDescription As String, i As Integer, K As Integer, DeltaRef As Double = 0
         Dim Px As Marker, D As Double, Delta_Marker_Min As Double = 0.02, P1 As Double, P2 As Double, P3 As Double
         If My.Computer.FileSystem.FileExists(FileGec) Then
-            ' ApplicationType 1 always starts from a new LineZero. Otherwise the existing one is
-            ' reused and its direction, inversion and origin are overwritten from the file.
-            If ApplicationType = 1 Or LineZero Is Nothing Then
+            ' The converter always starts from a new LineZero. Otherwise the existing one is reused
+            ' and its direction, inversion and origin are overwritten from the file.
+            If ApplicationType = HDConverterApp Or LineZero Is Nothing Then
                 LineZero = New LineZero
             End If
             LineZero.CurrentDirection = "L" : LineZero.CurrentInversion = False
@@ -352,7 +352,6 @@ Public Class TrajectoryManager
         Last_ZUtm = ZH
         ZoneUTM = Zone
         HemisphereUTM = Hemisphere
-        Const IDUSCITA = 130
         Dim Result As Integer = 0
         GPSEnabled = True
         If NMarkers = 0 Then
@@ -411,8 +410,8 @@ Public Class TrajectoryManager
                         End If
                     End If
                 Else
-                    ' A jump that is too fast or too short adds nothing and returns 130.
-                    Result = IDUSCITA
+                    ' A jump that is too fast or too short adds nothing and returns Error_JumpPosition (130).
+                    Result = Error_JumpPosition
                 End If
             End If
         End If
