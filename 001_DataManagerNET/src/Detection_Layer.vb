@@ -117,7 +117,7 @@ Friend Class Detection_Layer
         For It = 1 To Max__Tracks
             ' Status 2 marks a finished track, which becomes a new pipe while its slot is freed.
             ' Once Max__Pipes is reached the track keeps Status 2 and is taken on a later call.
-            If (MyTracks(It).Status = 2) And (NPipes < Max__Pipes) Then
+            If (MyTracks(It).Status = Detection_Status_Completed) And (NPipes < Max__Pipes) Then
                 NPipes += 1
                 With Pipes(NPipes)
                     MyTracks(It).GetAllPoints(NPts, VetIX, VetIY)
@@ -139,7 +139,7 @@ Friend Class Detection_Layer
             ' Live tracks are delivered again on every call. Their points go to the pipe with the
             ' same Id, and points at or before MyMaxIndexX are dropped, so repeats add nothing.
             ' Finished L tracks are only reset.
-            If (MyTracks(It).Status = 1) And MyTracks(It).ValidPoints Then
+            If (MyTracks(It).Status = Detection_Status_Active) And MyTracks(It).ValidPoints Then
                 Dim Found As Boolean = False
                 For IP = 1 To NPipes
                     If Not Found Then
@@ -159,7 +159,7 @@ Friend Class Detection_Layer
                     CreateLPipe(Pipes(NPipes), MyTracks(It).Id, NPts, VetIX, VetIY)
                 End If
 
-            ElseIf MyTracks(It).Status = 2 Then
+            ElseIf MyTracks(It).Status = Detection_Status_Completed Then
                 MyTracks(It).Reset()
 
             End If
@@ -454,11 +454,11 @@ Friend Class Detection_Layer
             For J = 0 To 1
                 Dim IT As Integer = 1
                 Dim NTry As Integer = 0
-                Do While (MyTracks(IT).Status <> 0) And (NTry < Max__Tracks)
+                Do While (MyTracks(IT).Status <> Detection_Status_Null) And (NTry < Max__Tracks)
                     IT = (IT Mod Max__Tracks) + 1
                     NTry += 1
                 Loop
-                If MyTracks(IT).Status = 0 Then MyTracks(IT).CheckTPipe(Me, P, (J = 1))
+                If MyTracks(IT).Status = Detection_Status_Null Then MyTracks(IT).CheckTPipe(Me, P, (J = 1))
             Next J
         Next P
 
@@ -477,7 +477,7 @@ Friend Class Detection_Layer
         For IndexX = XCampath To CampX - 4
             ' Update valid existing tracks
             For I = 1 To Max__Tracks
-                If MyTracks(I).Status = 1 Then
+                If MyTracks(I).Status = Detection_Status_Active Then
 
                     MyTracks(I).CheckLPipe(IndexX)
                 End If
@@ -491,7 +491,7 @@ Friend Class Detection_Layer
                     Dim Found As Boolean = False
                     Dim ItT As Integer = 1
                     Do While (Not Found) And (ItT <= Max__Tracks)
-                        If MyTracks(ItT).Status = 1 Then
+                        If MyTracks(ItT).Status = Detection_Status_Active Then
                             Found = MyTracks(ItT).BelongToMe(IndexX, IndexY, _
                                                              MyVar.Detection_Min_DX_Track, MyVar.Detection_Min_DY_Track)
                         End If
@@ -503,7 +503,7 @@ Friend Class Detection_Layer
                         ItT = 1
                         ' Takes the first free slot. If none is free, the search ends on slot
                         ' Max__Tracks and that track is restarted.
-                        Do While (MyTracks(ItT).Status <> 0) And (ItT < Max__Tracks)
+                        Do While (MyTracks(ItT).Status <> Detection_Status_Null) And (ItT < Max__Tracks)
                             ItT += 1
                         Loop
 

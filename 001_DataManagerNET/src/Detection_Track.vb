@@ -31,7 +31,7 @@ Friend Class Detection_Track
 
   Public Sub Reset()
 
-    Status = 0
+    Status = Detection_Status_Null
     Max_Points = 0
     NPoints = 0
     MaxIndexX = 0
@@ -179,7 +179,7 @@ Friend Class Detection_Track
     If Score >= MinScore Then
 
       'We have found the point.
-      Status = 2
+      Status = Detection_Status_Completed
       ValidPoints = True
       Id = MyVar.GetTargetIndex()
 
@@ -347,7 +347,7 @@ Friend Class Detection_Track
 
     ' Marking the cell as 3 stops it from being taken again as an unclaimed 2 by another track.
     MyDetectionLayer.SetValue(False, Index_X, Index_Y, 3)
-    Status = 1
+    Status = Detection_Status_Active
 
     DeltaY(0) = 0
     DeltaY(1) = 1
@@ -410,7 +410,7 @@ Friend Class Detection_Track
       ' Detection_L_Track_Loss.
       If (Index_X - IdX(NPoints)) * MyDetectionLayer.XCell >= MyVar.Detection_L_Track_Loss Then
 
-        Status = 2
+        Status = Detection_Status_Completed
 
       End If
 
