@@ -28,7 +28,7 @@ Public Class ProcessSettings
     Public EnabledClearT As Boolean = True
     Public EnabledMigrationT As Boolean = True
     Public EnabledSTCT As Boolean = True
-    Public STCT_Type As Integer = 1
+    Public STCT_Type As Integer = STCT_Type_OnlyOnTScan
     Public STCT_MaxCounter As Integer = 128
     Public EnabledLowPassFilterX As Boolean = True
     Public EnabledDetectionCrossPipes As Boolean = False
