@@ -66,25 +66,25 @@ Friend Module DXI_General_Module
     ' written only when exactly one of PostProcessingActive and the type's write flag is set.
     Select Case MyDataType
 
-      Case 1
+      Case RawData
 
         If MyVar.PostProcessingActive Or MyVar.WriteRawFilesDuringAcq = False Then Exit Sub
         MyType = "RAW_"
 
-      Case 2
+      Case StdProcessData
 
         If (Not MyVar.PostProcessingActive And Not MyVar.WriteProcessedFilesDuringAcq) Or (MyVar.PostProcessingActive And MyVar.WriteProcessedFilesDuringAcq) Then Exit Sub
         MyType = "PRC_"
         ProcessingSteps.Add("Standard Process")
 
-      Case 3
+      Case MigratedData
 
         If (Not MyVar.PostProcessingActive And Not MyVar.WriteMigratedFilesDuringAcq) Or (MyVar.PostProcessingActive And MyVar.WriteMigratedFilesDuringAcq) Then Exit Sub
         MyType = "PRC_"
         ProcessingSteps.Add("Standard Process")
         ProcessingSteps.Add("Migration")
 
-      Case 4
+      Case DetectionData
 
         If (Not MyVar.PostProcessingActive And Not MyVar.WriteDetectedFilesDuringAcq) Or (MyVar.PostProcessingActive And MyVar.WriteDetectedFilesDuringAcq) Then Exit Sub
         MyType = "PRC_"
@@ -178,7 +178,7 @@ Friend Module DXI_General_Module
         DataBytes(Index + 3) = Buffer(0)
         DataBytes(Index + 4) = Buffer(1)
         ' Detection files record the layer count in place of the sample count.
-        If MyDataType = 4 Then
+        If MyDataType = DetectionData Then
           Buffer = BitConverter.GetBytes(MyVar.NumLayersForDetection(J))
         Else
           Buffer = BitConverter.GetBytes(Channels(J).NSamples)

@@ -20,7 +20,7 @@ Public Class DXI_Channel
         Xs = Channel_Config.Xs
         IdChannel = Channel_Config.Id
         NSamples = Channel_Config.NSamples
-        If (MyDataType = 4) Then
+        If (MyDataType = DetectionData) Then
             NSamples = MyVar.NumLayersForDetection(IdChannel)
         End If
         IdSweepMin = Id_SweepMin
@@ -233,7 +233,7 @@ Friend Class DXI_Scan
 
         ' This fill value marks sweeps with no measurement. Data type 4 uses 0 instead.
         NoDataValue = 32000
-        If MyDataType = 4 Then
+        If MyDataType = DetectionData Then
             NoDataValue = 0
         End If
         ' Without data, IdOffset is still advanced once per requested sweep, so callers keep their

@@ -104,7 +104,7 @@ Friend Class DXI_Swath
 
     Public Sub UpdatePropvel()
         ' Data type 4 keeps the depth cells set in Init.
-        If MyDataType = 4 Then Exit Sub
+        If MyDataType = DetectionData Then Exit Sub
 
         Dim IdChannel As Integer
         Dim ChannelIndex As Integer

@@ -532,7 +532,7 @@ Module ReviewModule
             End If
         End If
         If GetCscan = 0 Then
-            If DataType = 4 Then
+            If DataType = DetectionData Then
                 IdDepthMin = 1
                 IdDepthMax = 1
             Else
@@ -715,7 +715,7 @@ Module ReviewModule
                 Y2 = (NCScan - 1) * CampYOut
                 DXIin.WriteHeaderCScan(Path1, CampX, NChannels, NCScan, YCell, Res, CampYOut, TimeStamp)
                 For i = 1 To FilesScan.Count
-                    If FilesScan(i).IdSwath = IdSwath And FilesScan(i).DataType = 4 Then
+                    If FilesScan(i).IdSwath = IdSwath And FilesScan(i).DataType = DetectionData Then
                         DXIin.ReadHeader(FilesScan(i).Filename)
                         DXIin.Load(FilesScan(i).Filename)
                         DXIin.GetCScan(Array, X1, X2, 0, 0, 25, CampX, J2Buffer)

@@ -93,7 +93,7 @@ Friend Class Swath
 
         MyData(1) = Nothing
         MyData(1) = New DXI_Swath
-        MyData(1).MyDataType = 1
+        MyData(1).MyDataType = RawData
         ' The labels are added after each Init, so the collection holds 0, 1, 2 and 3 entries when
         ' data types 1, 2, 3 and 4 are initialised.
         MyData(1).Init(MySystemConfig, 8096, ZonePath, ProcessingSteps, Me)
@@ -101,19 +101,19 @@ Friend Class Swath
 
         MyData(2) = Nothing
         MyData(2) = New DXI_Swath
-        MyData(2).MyDataType = 2
+        MyData(2).MyDataType = StdProcessData
         MyData(2).Init(MySystemConfig, 8096, ZonePath, ProcessingSteps, Me)
         ProcessingSteps.Add("MIGRATION", Nothing, Nothing, Nothing)
 
         MyData(3) = Nothing
         MyData(3) = New DXI_Swath
-        MyData(3).MyDataType = 3
+        MyData(3).MyDataType = MigratedData
         MyData(3).Init(MySystemConfig, 8096, ZonePath, ProcessingSteps, Me)
         ProcessingSteps.Add("DETECTION", Nothing, Nothing, Nothing)
 
         MyData(4) = Nothing
         MyData(4) = New DXI_Swath
-        MyData(4).MyDataType = 4
+        MyData(4).MyDataType = DetectionData
         MyData(4).Init(MySystemConfig, NumLayersForDetection(1), ZonePath, ProcessingSteps, Me)
 
     End Sub
