@@ -886,7 +886,7 @@ Public Class DXI_In
 
             '   Fill FileList and information
             For Idp = 0 To Coll.Count - 1
-                FileName = Coll.Item(Idp).ToString
+                FileName = Coll.Item(Idp)
                 ReadHeader(FileName)
                 '   Add file and file specs to the collection
                 Dim RawFileInfo As New ScanFileInfo

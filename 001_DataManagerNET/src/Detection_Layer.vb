@@ -555,7 +555,7 @@ Friend Class Detection_Layer
         Dim I0 As Integer
         ' Data(1) holds sample IdSampleMin. With an unclamped window of IDmax-20 to IDmax+20 the
         ' peak sits at Data(21), so I0 starts at 19, IFmax at 23 and I2 at 20.
-        I0 = CInt(IdSampleMax + IdSampleMin) / 2 - IdSampleMin - 1
+        I0 = (IdSampleMax + IdSampleMin) / 2 - IdSampleMin - 1
         Dim VersVecchia As Single = -DataMax * DataMax
         Dim VersNuova As Single = VersVecchia * 0.999
 
@@ -569,7 +569,7 @@ Friend Class Detection_Layer
         I0 = I0 + 1
 
         Dim IFmax As Integer
-        IFmax = CInt(IdSampleMax + IdSampleMin) / 2 - IdSampleMin + 3
+        IFmax = (IdSampleMax + IdSampleMin) / 2 - IdSampleMin + 3
 
         Dim Vold As Single = -DataMax * DataMax
         Dim Vnew As Single = Vold * 0.999
@@ -584,7 +584,7 @@ Friend Class Detection_Layer
 
         ' Cerco lo Zero
         Dim I2 As Integer
-        I2 = CInt(IdSampleMax + IdSampleMin) / 2 - IdSampleMin
+        I2 = (IdSampleMax + IdSampleMin) / 2 - IdSampleMin
         ' When the two opposite lobes differ in magnitude, the zero crossing is searched forward
         ' from the centre; otherwise backward.
         If Math.Abs(Data(IFmax)) - Math.Abs(Data(I0)) <> 0 Then

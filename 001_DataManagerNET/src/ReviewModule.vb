@@ -182,7 +182,7 @@ Module ReviewModule
         FileList = My.Computer.FileSystem.GetFiles(Path, Microsoft.VisualBasic.FileIO.SearchOption.SearchTopLevelOnly, "*.Scan")
         FilesScan.Clear()
         For i = 0 To FileList.Count - 1
-            NameFile = FileList(i).ToString
+            NameFile = FileList(i)
             DXIin.ReadHeader(NameFile)
             SFI = New ScanFileInfo
             SFI.Init(DXIin)
