@@ -219,31 +219,30 @@ Public Class DXIScan
     ''' <remarks></remarks>
     Public Sub InitFromFile(ByVal System_Config As GPR_System_Configuration, ByRef Mission_path As String, ByVal FileScan As String)
         Dim isInterpolated As Boolean
-        Dim TempSweep, TempChannel, TempClock As Integer
-        Dim TempCounter As Long = 0
+        Dim ChannelId, WheelCounter, ClockCounter As Integer
+        Dim RecOffset As Long = 0
         Dim TimeStamp As Double
         SystemConfig = System_Config
         MissionPath = Mission_path
         ReadHeader(FileScan)
 
         For i = 0 To SystemConfig.Channels.Count - 1
-            TempSweep = SystemConfig.Channels(i).Id
-            Channels(TempSweep) = New DXIChannel
-            Channels(TempSweep).Init(SystemConfig.Channels(i), IdSweepMin(TempSweep), IdSweepMax(TempSweep))
-            Channels(TempSweep).IdChannel = TempSweep
+            ChannelId = SystemConfig.Channels(i).Id
+            Channels(ChannelId) = New DXIChannel
+            Channels(ChannelId).Init(SystemConfig.Channels(i), IdSweepMin(ChannelId), IdSweepMax(ChannelId))
+            Channels(ChannelId).IdChannel = ChannelId
         Next
         Load(FileScan)
-        Do While TempCounter >= 0
-            ' TempSweep receives the channel id and TempChannel receives the wheel counter. The
-            ' returned value is the record offset, and -1 ends the loop.
-            TempCounter = GetSweepIndex(isInterpolated, TempSweep, TempClock, TempChannel)
+        Do While RecOffset >= 0
+            ' The returned value is the record offset, and -1 ends the loop.
+            RecOffset = GetSweepIndex(isInterpolated, ChannelId, ClockCounter, WheelCounter)
             ' Records whose channel id is outside 1..nChannels are stepped over without being
             ' indexed.
-            If TempSweep > 0 And TempSweep <= nChannels Then
+            If ChannelId > 0 And ChannelId <= nChannels Then
                 ' Clock counter ticks are scaled by 0.00001, so 250000 ticks give a time stamp of
                 ' 2.5.
-                TimeStamp = TempClock * 0.00001
-                If TempCounter > 0 Then Channels(TempSweep).AddSweep(TempCounter, TimeStamp)
+                TimeStamp = ClockCounter * 0.00001
+                If RecOffset > 0 Then Channels(ChannelId).AddSweep(RecOffset, TimeStamp)
             End If
         Loop
     End Sub
