@@ -559,11 +559,11 @@ Public Class DXIScan
         Dim temps As String
         Dim ii As Integer
         Dim IdLine As Integer
-        Dim IdSwath As Integer
+        Dim IdCh As Integer
         Dim TCoord As Single
         Dim Depth As Single
         Dim IdSweep As Integer
-        Dim IdChannel As Integer
+        Dim IdSample As Integer
         Dim TCoordf As Single
         Dim ytot As Single
         Dim xtot As Single
@@ -597,31 +597,28 @@ Public Class DXIScan
                                 Input(HDFileNum, NPoints)
                                 For ii = 1 To NPoints
                                     Input(HDFileNum, IdLine)
-                                    Input(HDFileNum, IdSwath)
+                                    Input(HDFileNum, IdCh)
                                     Input(HDFileNum, TCoord)
                                     Input(HDFileNum, ytot)
                                     Input(HDFileNum, Depth)
                                     Input(HDFileNum, xtot)
 
-                                    ' Here the local IdSwath is the channel index and IdChannel
-                                    ' holds the sample index. The sweep is (TCoord - Xs) / XCell +
-                                    ' 1, rounded to an Integer, so Xs 0, XCell 0.05 and TCoord 1.0
-                                    ' give 21.
-                                    IdSweep = (TCoord - Channels(IdSwath).MyConfig.Xs) / Channels(IdSwath).MyConfig.XCell + 1
-                                    IdChannel = Depth / Channels(IdSwath).MyConfig.YCell + 1
-                                    TCoordf = (IdSweep - IdSweepMin(IdSwath)) * Channels(IdSwath).MyConfig.XCell + Channels(IdSwath).MyConfig.Xs
-                                    If IdSweep >= IdSweepMin(IdSwath) And IdSweep <= IdSweepMax(IdSwath) Then
-                                        ' Me. is needed because the local IdSwath hides the field.
+                                    ' The sweep is (TCoord - Xs) / XCell + 1, rounded to an
+                                    ' Integer, so Xs 0, XCell 0.05 and TCoord 1.0 give 21.
+                                    IdSweep = (TCoord - Channels(IdCh).MyConfig.Xs) / Channels(IdCh).MyConfig.XCell + 1
+                                    IdSample = Depth / Channels(IdCh).MyConfig.YCell + 1
+                                    TCoordf = (IdSweep - IdSweepMin(IdCh)) * Channels(IdCh).MyConfig.XCell + Channels(IdCh).MyConfig.Xs
+                                    If IdSweep >= IdSweepMin(IdCh) And IdSweep <= IdSweepMax(IdCh) Then
                                         ' Only points of this swath inside this scan's sweep range
                                         ' are kept.
-                                        If IdLine = Me.IdSwath Then
+                                        If IdLine = IdSwath Then
                                             SinglePoint = New SinglePoint
                                             With SinglePoint
-                                                .IdChannel = IdSwath
+                                                .IdChannel = IdCh
                                                 ' The sweep number is made relative to this scan, so
                                                 ' 32005 with IdSweepMin 32001 becomes 5.
-                                                .IdSWeep = IdSweep - IdSweepMin(IdSwath) + 1
-                                                .IdSample = IdChannel
+                                                .IdSWeep = IdSweep - IdSweepMin(IdCh) + 1
+                                                .IdSample = IdSample
                                                 .LCoord = ytot
                                                 .TCoord = TCoordf
                                                 .Depth = Depth
