@@ -2510,15 +2510,13 @@ Public Class DXISwath
                 ' tail is copied from channel 1.
                 If (MyChannels(1).CampX - MyChannels(IdCh).CampX) < 2 Then
                     For IdScan = 1 To MyChannels(IdCh).CampX
-                        ' Encoder0 holds clock values and ClockCounter0 holds encoder values. The
-                        ' write-back swaps them again, so each array keeps its own kind.
-                        Encoder0(IdScan) = MyChannels(IdCh).ClockCounter(IdScan)
-                        ClockCounter0(IdScan) = MyChannels(IdCh).Encoder(IdScan)
+                        ClockCounter0(IdScan) = MyChannels(IdCh).ClockCounter(IdScan)
+                        Encoder0(IdScan) = MyChannels(IdCh).Encoder(IdScan)
 
                     Next
                     For IdScan = MyChannels(IdCh).CampX + 1 To MyChannels(1).CampX
-                        Encoder0(IdScan) = MyChannels(1).ClockCounter(IdScan)
-                        ClockCounter0(IdScan) = MyChannels(1).Encoder(IdScan)
+                        ClockCounter0(IdScan) = MyChannels(1).ClockCounter(IdScan)
+                        Encoder0(IdScan) = MyChannels(1).Encoder(IdScan)
 
                     Next
                     ReDim MyChannels(IdCh).ClockCounter(MyChannels(1).CampX)
@@ -2526,8 +2524,8 @@ Public Class DXISwath
 
                     For IdScan = 1 To MyChannels(1).CampX
 
-                        MyChannels(IdCh).ClockCounter(IdScan) = Encoder0(IdScan)
-                        MyChannels(IdCh).Encoder(IdScan) = ClockCounter0(IdScan)
+                        MyChannels(IdCh).ClockCounter(IdScan) = ClockCounter0(IdScan)
+                        MyChannels(IdCh).Encoder(IdScan) = Encoder0(IdScan)
 
                     Next
                 Else
@@ -2538,21 +2536,21 @@ Public Class DXISwath
                     For IdScan = 1 To MyChannels(IdCh).CampX
                         If IdScan1 < MyChannels(1).CampX Then
                             IdScan1 = IdScan1 + 1
-                            Encoder0(IdScan1) = MyChannels(IdCh).ClockCounter(IdScan)
-                            ClockCounter0(IdScan1) = MyChannels(IdCh).Encoder(IdScan)
+                            ClockCounter0(IdScan1) = MyChannels(IdCh).ClockCounter(IdScan)
+                            Encoder0(IdScan1) = MyChannels(IdCh).Encoder(IdScan)
 
                         End If
                         If IdScan1 < MyChannels(1).CampX Then
                             IdScan1 = IdScan1 + 1
-                            Encoder0(IdScan1) = MyChannels(IdCh).ClockCounter(IdScan)
-                            ClockCounter0(IdScan1) = MyChannels(IdCh).Encoder(IdScan)
+                            ClockCounter0(IdScan1) = MyChannels(IdCh).ClockCounter(IdScan)
+                            Encoder0(IdScan1) = MyChannels(IdCh).Encoder(IdScan)
 
                         End If
 
                     Next
                     For IdScan = IdScan1 + 1 To MyChannels(1).CampX
-                        Encoder0(IdScan) = MyChannels(1).ClockCounter(IdScan)
-                        ClockCounter0(IdScan) = MyChannels(1).Encoder(IdScan)
+                        ClockCounter0(IdScan) = MyChannels(1).ClockCounter(IdScan)
+                        Encoder0(IdScan) = MyChannels(1).Encoder(IdScan)
 
                     Next
 
@@ -2561,8 +2559,8 @@ Public Class DXISwath
 
                     For IdScan = 1 To MyChannels(1).CampX
 
-                        MyChannels(IdCh).ClockCounter(IdScan) = Encoder0(IdScan)
-                        MyChannels(IdCh).Encoder(IdScan) = ClockCounter0(IdScan)
+                        MyChannels(IdCh).ClockCounter(IdScan) = ClockCounter0(IdScan)
+                        MyChannels(IdCh).Encoder(IdScan) = Encoder0(IdScan)
 
                     Next
                 End If
