@@ -586,9 +586,7 @@ Public Class DXISwath
                             End If
                         Next
 
-                        Dim byaw As Boolean
-                        byaw = GpsOk
-                        ConvertIntoDTThisChannel(byaw, SystemConfig.Channels.Item(IdChannel - 1), Markers, IdStep, x0, NSample0, PositionStampA, Values, OutputPath, Ext, FormConverter)
+                        ConvertIntoDTThisChannel(GpsOk, SystemConfig.Channels.Item(IdChannel - 1), Markers, IdStep, x0, NSample0, PositionStampA, Values, OutputPath, Ext, FormConverter)
                     End If
                 Next
                 FormConverter.ProgressBar1.Value = FormConverter.ProgressBar1.Value + 1
