@@ -326,7 +326,7 @@ Public Class GpsManager
     ''' "Infoefgh.txt".
     ''' </summary>
     Private Function GetGPSMarkers_FromFileTxt() As Boolean
-        Dim FileHand, SweEy, Flagstrength, RawData As Integer
+        Dim FileHand, IdSweep, Flagstrength, RawData As Integer
         Dim FileName, Riga As String
         Dim strings() As String = New String(0) {}
         Dim Index As Integer = InStrRev(MyBscan.FileSection, ".") + 2
@@ -377,13 +377,13 @@ Public Class GpsManager
                     Riga = LineInput(FileHand)
                     ParserString(Riga, ";", NumSubStrings, strings)
                     Flagstrength = strings(1)
-                    SweEy = strings(2)
+                    IdSweep = strings(2)
                     RawData = strings(NumSubStrings)
                     ' Only rows with a sweep in 1..CampX, a last field of 1 and a second field of
                     ' 1 or 2 set a timestamp. Other sweeps keep 0.
-                    If (SweEy > 0) And (SweEy <= MyBscan.CampX) And (RawData = 1) And ((Flagstrength = 1) Or (Flagstrength = 2)) Then
+                    If (IdSweep > 0) And (IdSweep <= MyBscan.CampX) And (RawData = 1) And ((Flagstrength = 1) Or (Flagstrength = 2)) Then
                         ' 4500000 gives 45 seconds.
-                        TimeStampEachSweep(SweEy) = strings(NumSubStrings - 1) / 100000
+                        TimeStampEachSweep(IdSweep) = strings(NumSubStrings - 1) / 100000
                     End If
                 End While
                 FileClose(FileHand)
