@@ -272,8 +272,8 @@ Public Class FormProcessSettings
             Next i
 
             MyPoint = New SinglePoint
-            MyPoint.Depth = CSng(MyDepth)
-            MyPoint.IdSample = CInt(Idx)
+            MyPoint.Depth = MyDepth
+            MyPoint.IdSample = Idx
             ' y = YBottom maps to ValueMin_dB (-20) and y = 0 maps to ValueMax_dB (80). With
             ' YBottom 247, y = 123.5 gives 0.5 * 100 - 20 = 30 dB.
             MyPoint.Value = CSng(Math.Abs(e.Y - YBottom) / YBottom * (ValueMax_dB - ValueMin_dB) + ValueMin_dB)
@@ -366,7 +366,6 @@ Public Class FormProcessSettings
         ' lands on the field that failed.
         On Error GoTo L0
         Dim ErrorMessage As String
-        Dim abc As Integer
         Dim MyData As Single
         Dim MyMax As Single
 
@@ -518,7 +517,7 @@ Public Class FormProcessSettings
         Exit Function
 
 L0:
-        abc = MsgBox(ErrorMessage, MsgBoxStyle.Exclamation)
+        MsgBox(ErrorMessage, MsgBoxStyle.Exclamation)
         ValidData = False
 
     End Function
