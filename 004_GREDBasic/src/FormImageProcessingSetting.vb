@@ -27,10 +27,9 @@ Public Class FormImageProcessingSetting
         ReDim Cell((2 * HalfWidth + 1) * (2 * HalfWidth + 1))
 
         CellCounter = 0
-        ' Loops fix -5..5 to match HalfWidth; cell (i,j) sits at index (i+5)*11+(j+5)+1, so the
-        ' centre is 61.
-        For i = -5 To 5
-            For j = -5 To 5
+        ' Cell (i,j) sits at index (i+5)*11+(j+5)+1, so the centre is 61.
+        For i = -HalfWidth To HalfWidth
+            For j = -HalfWidth To HalfWidth
                 CellCounter += 1
                 Cell(CellCounter) = New ImageCell
                 Cell(CellCounter).Resize()
@@ -56,8 +55,8 @@ Public Class FormImageProcessingSetting
                 .NCells = 0
                 CellCounter = 0
                 ' Must walk cells in the same order as when they were created.
-                For i = -5 To 5
-                    For j = -5 To 5
+                For i = -HalfWidth To HalfWidth
+                    For j = -HalfWidth To HalfWidth
                         CellCounter += 1
                         If Cell(CellCounter).Valid Then
                             .NCells += 1
