@@ -71,8 +71,8 @@ Module DecodeGpsString
             Dim I1 As Integer
             Dim I2 As Integer
             Dim DegLat As Integer
-            Dim DegLong As Integer
-            Dim LongDEG, LatDEG As Integer
+            Dim LongMinInt As Integer
+            Dim LongDEG, LatMinInt As Integer
             Dim MinLat, MinLong As Double
             ' $GPGGA,
             If Mid(Str, 1, 1) = "$" And Mid(Str, 4, 3) = "GGA" Then
@@ -101,8 +101,8 @@ Module DecodeGpsString
                 ' fraction digits read after the point and padded on the right. For example,
                 ' "4530.25" gives 45 degrees and 30.25 minutes. Digits past the sixth are dropped.
                 DegLat = CLng(Mid(stLat, 1, 2))
-                LatDEG = CLng(Mid(stLat, 3, 2))
-                MinLat = LatDEG + CLng(Pad(Mid(stLat, 6, 6), 6, "0")) / (10 ^ 6)
+                LatMinInt = CLng(Mid(stLat, 3, 2))
+                MinLat = LatMinInt + CLng(Pad(Mid(stLat, 6, 6), 6, "0")) / (10 ^ 6)
 
 
                 If UCase(Sign_Lat) = "S" Then
@@ -171,8 +171,8 @@ Module DecodeGpsString
 
                     ' Longitude uses three degree digits, so its fraction starts at character 7.
                     LongDEG = CLng(Mid(stLong, 1, 3))
-                    DegLong = CLng(Mid(stLong, 4, 2))
-                    MinLong = DegLong + CLng(Pad(Mid(stLong, 7, 6), 6, "0")) / (10 ^ 6)
+                    LongMinInt = CLng(Mid(stLong, 4, 2))
+                    MinLong = LongMinInt + CLng(Pad(Mid(stLong, 7, 6), 6, "0")) / (10 ^ 6)
 
                     Alt = Val(Gon_L)
                     If UCase(Sign_L) = "W" Then
