@@ -2373,10 +2373,10 @@ Public Class DXISwath
 
     ''' <summary>
     ''' Writes one row per channel per trace into the Info file, with trace times taken by linear
-    ''' interpolation over the marker indices. The MissionPath parameter shadows the field; MakeGec
-    ''' passes OutputPath, so the file lands in the output folder.
+    ''' interpolation over the marker indices. The file lands in OutputPath, the output folder
+    ''' MakeGec passes.
     ''' </summary>
-    Private Sub WriteFileInfo(ByRef Markers As Collection, ByRef CampX As Integer, ByRef MissionPath As String, ByRef IdScan As Integer)
+    Private Sub WriteFileInfo(ByRef Markers As Collection, ByRef CampX As Integer, ByRef OutputPath As String, ByRef IdScan As Integer)
 
         Dim TimeStamp(), IdMarker(), XMarkers(), TOraria(), TUTC_h() As Double
         Dim X(), Y(), Z() As Double
@@ -2404,7 +2404,7 @@ Public Class DXISwath
             TOraria(i) = LinearInterpolation(Markers.Count, Xmarkers, TimeStamp, i)
         Next
 
-        FileInfo = MissionPath & "\Info" & Mid(10000 + IdScan, 2, 4) & ".txt"
+        FileInfo = OutputPath & "\Info" & Mid(10000 + IdScan, 2, 4) & ".txt"
         ConvertedFiles.Add(FileInfo)
         FileApp = FreeFile()
         BaseApp = FreeFile()
