@@ -1182,7 +1182,7 @@ Public Class DXISwath
 
         ' Both branches pass Ys as the X argument and Xs as the Y argument, and pull acquisition
         ' also negates them. Example: a TX at Xs 0.3 and Ys 0.1 goes out as XTx -0.1 and YTx -0.3.
-        ' CInt rounds the frequency to whole MHz.
+        ' CInt hands the native call a copy of the frequency, so nothing is written back into it.
         If TrajectoryManager.AcqPull Then
             WriteFileDTMkrs(CampX, Ch.NSamples, Ch.MyTX.Ys * (-1.0#), Ch.MyTX.Xs * (-1.0#), _
                                             Ch.MyRx.Ys * (-1.0#), Ch.MyRx.Xs * (-1.0#), CInt(Ch.MyTX.Freq_MHz), _
