@@ -174,7 +174,7 @@ Public Class FormConverter
     Private Sub CommandConvert_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CommandConvert.Click
         LoadPropagationVelocity(LabelInput.Text)
         Dim MyDXISwath As New DXISwath
-        Dim SwathCount As Integer
+        Dim StepCells As Integer
         Dim assume_zero_pos As Boolean
         Dim i As Integer
 
@@ -250,11 +250,11 @@ Public Class FormConverter
 
                 ' The step is converted to internal units, truncated to a whole number, then
                 ' divided by XCell. For example, step 100 and XCell 0.03 give 3333.
-                SwathCount = CLng(GRED_Basic.Utility.ConvNewSTNDToX(TextXStep.Text)) / XCell
+                StepCells = CLng(GRED_Basic.Utility.ConvNewSTNDToX(TextXStep.Text)) / XCell
 
                 ' This snaps the output step to a whole multiple of XCell, rounded to three
                 ' decimals. For example, 3333 * 0.03 gives 99.99, not 100.
-                New_dT = CLng(1000 * SwathCount * XCell) / 1000
+                New_dT = CLng(1000 * StepCells * XCell) / 1000
 
 
                 CommandConvert.Enabled = False
@@ -391,18 +391,18 @@ Public Class FormConverter
         On Error GoTo Err_ValidData
         ValidData = False
         Dim strComment As String
-        Dim XCell As Single
+        Dim XStep As Single
         TextXStep.Focus()
         strComment = Language.Keys(432) + ": " + Language.Keys(84)
         ' A non-numeric step fails here with the generic message in strComment, before the range
         ' check.
-        XCell = TextXStep.Text
-        XCell = GRED_Basic.Utility.ConvNewSTNDToX(TextXStep.Text)
-        If XCell < MinXStep Or XCell > MaxXstep Then
+        XStep = TextXStep.Text
+        XStep = GRED_Basic.Utility.ConvNewSTNDToX(TextXStep.Text)
+        If XStep < MinXStep Or XStep > MaxXstep Then
             strComment = Language.Keys(432) & " " & Language.Keys(348) & ": " & GRED_Basic.Utility.ConvXToNewSTND(1, MinXStep) & "  -  " & GRED_Basic.Utility.ConvXToNewSTND(1, MaxXstep) & " " & GRED_Basic.Utility.NEW_X_AXIS
             ' Assigning a non-numeric string to a Single raises a conversion error. That jumps to
             ' Err_ValidData, shows the range message and returns False.
-            XCell = "p"
+            XStep = "p"
         End If
         ValidData = True
         Exit Function
