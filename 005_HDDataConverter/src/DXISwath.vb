@@ -209,7 +209,7 @@ Public Class DXISwath
         Dim XH() As Double, YH() As Double, ZH() As Double
         Dim GpsOk As Boolean
         Dim NValidMarckers As Integer
-        Dim IdChannel As Integer
+        Dim IdMarker As Integer
 
         ' Here CampY receives the trace count and CampX the samples per trace. Example: 101 traces
         ' at 0.05 from 2.0 give XMax 7.0.
@@ -250,20 +250,20 @@ Public Class DXISwath
 
             Markers.Clear()
 
-            For IdChannel = 1 To NValidMarckers
+            For IdMarker = 1 To NValidMarckers
                 Dim MyMarker As New Marker
                 Dim DeltaX As Double
-                MyMarker.XH = XH(IdChannel)
-                MyMarker.YH = YH(IdChannel)
-                MyMarker.ZH = ZH(IdChannel)
-                MyMarker.Time = PositionStamp(IdChannel)
-                If IdChannel > 1 Then
+                MyMarker.XH = XH(IdMarker)
+                MyMarker.YH = YH(IdMarker)
+                MyMarker.ZH = ZH(IdMarker)
+                MyMarker.Time = PositionStamp(IdMarker)
+                If IdMarker > 1 Then
                     ' Xs is the cumulative 3D path length: points (0,0,0) then (3,4,0) give 0 and
                     ' 5.
-                    DeltaX = Math.Sqrt((XH(IdChannel) - XH(IdChannel - 1)) * (XH(IdChannel) - XH(IdChannel - 1)) + _
-                                    (YH(IdChannel) - YH(IdChannel - 1)) * (YH(IdChannel) - YH(IdChannel - 1)) + _
-                                    (ZH(IdChannel) - ZH(IdChannel - 1)) * (ZH(IdChannel) - ZH(IdChannel - 1)))
-                    MyMarker.Xs = Markers(IdChannel - 1).Xs + DeltaX
+                    DeltaX = Math.Sqrt((XH(IdMarker) - XH(IdMarker - 1)) * (XH(IdMarker) - XH(IdMarker - 1)) + _
+                                    (YH(IdMarker) - YH(IdMarker - 1)) * (YH(IdMarker) - YH(IdMarker - 1)) + _
+                                    (ZH(IdMarker) - ZH(IdMarker - 1)) * (ZH(IdMarker) - ZH(IdMarker - 1)))
+                    MyMarker.Xs = Markers(IdMarker - 1).Xs + DeltaX
                 Else
                     MyMarker.Xs = 0
                 End If
