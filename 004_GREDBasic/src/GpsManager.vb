@@ -112,14 +112,14 @@ Public Class GpsManager
     Private Sub CheckGpsPoints(ByVal RTK As Boolean, ByVal Max_AngularVariation As Single, ByVal Max_Speed As Single, ByVal Min_Distance As Single)
         Dim i, j As Integer
         Dim Angle, DistanceBetweenTwoPoints, TimeDistancePoints As Double
-        Dim TimePrec As Double
+        Dim Speed As Double
         For i = 1 To GPSPoints.Count - 1
             DistanceBetweenTwoPoints = 0
             ' Both start at twice their limit so the loop condition holds on the first pass.
-            TimePrec = Max_Speed * 2
+            Speed = Max_Speed * 2
             Angle = Max_AngularVariation * 2
             j = i + 1
-            Do While (((DistanceBetweenTwoPoints < Min_Distance) Or (TimePrec > Max_Speed) Or (Angle > Max_AngularVariation)) And (j <= GPSPoints.Count))
+            Do While (((DistanceBetweenTwoPoints < Min_Distance) Or (Speed > Max_Speed) Or (Angle > Max_AngularVariation)) And (j <= GPSPoints.Count))
                 If ((GPSPoints(i).Code = 0) And (GPSPoints(j).Code = 0)) Then
                     DistanceBetweenTwoPoints = Math.Sqrt((GPSPoints(i).XUtm - GPSPoints(j).XUtm) * (GPSPoints(i).XUtm - GPSPoints(j).XUtm) + (GPSPoints(i).YUtm - GPSPoints(j).YUtm) * (GPSPoints(i).YUtm - GPSPoints(j).YUtm))
                     TimeDistancePoints = Math.Abs(GPSPoints(i).TimeStamp - GPSPoints(j).TimeStamp)
@@ -133,11 +133,11 @@ Public Class GpsManager
                     ' Units are UTM units per second, since timestamps are seconds of the day.
                     ' Equal timestamps with a nonzero distance give infinity, which marks the fix
                     ' as too fast.
-                    TimePrec = DistanceBetweenTwoPoints / TimeDistancePoints
+                    Speed = DistanceBetweenTwoPoints / TimeDistancePoints
                     If DistanceBetweenTwoPoints < Min_Distance Then GPSPoints(j).Code = 1
                     ' When both tests fail, the later assignment wins. Any nonzero code removes
                     ' the fix.
-                    If TimePrec > Max_Speed Then GPSPoints(j).Code = 2
+                    If Speed > Max_Speed Then GPSPoints(j).Code = 2
                 End If
                 j = j + 1
             Loop
@@ -419,7 +419,7 @@ Public Class GpsManager
     ''' when both conversions report 0, though the point is filled either way.
     ''' </summary>
     Private Function DecodeGPSString_GPGGA(ByVal NumSubStrings As Integer, ByVal SubStrings() As String, ByRef P As SinglePoint, ByRef NumSat As Integer, ByRef PDOP As Integer) As Boolean
-        Dim TimePrec, Min As Single
+        Dim Hours, Minutes As Single
         Dim lat, lonWE, FlagGnss As Integer
         Dim latmin, lonmin As Double
         Dim NS, EW As String
@@ -433,10 +433,10 @@ Public Class GpsManager
                     FlagGnss = SubStrings(7)
                     If FlagGnss <> 0 Then
                         NumSat = CInt(SubStrings(8))
-                        TimePrec = Val(Mid((SubStrings(2)), 1, 2))
-                        Min = Val(Mid((SubStrings(2)), 3, 2))
+                        Hours = Val(Mid((SubStrings(2)), 1, 2))
+                        Minutes = Val(Mid((SubStrings(2)), 3, 2))
                         Dim Sec As Double = Val(Mid((SubStrings(2)), 5))
-                        P.TimeStamp = TimePrec * 3600 + Min * 60 + Sec
+                        P.TimeStamp = Hours * 3600 + Minutes * 60 + Sec
                         P.Valid = True
                         ' Latitude is degrees from characters 1–2 and minutes, with their
                         ' fraction, from character 3 on. So "4530.250000" gives 45°
@@ -471,8 +471,8 @@ Public Class GpsManager
     ''' whenever Min_Satellites is at most 10.
     ''' </summary>
     Private Function DecodeGPSString_GPGGA_TS(ByVal NumSubStrings As Integer, ByVal SubStrings() As String, ByRef P As SinglePoint, ByRef NumSat As Integer, ByRef PDOP As Integer) As Boolean
-        Dim TimePrec As Single
-        Dim Min As Single
+        Dim Hours As Single
+        Dim Minutes As Single
 
         Dim NS, EW As String
         DecodeGPSString_GPGGA_TS = False
@@ -489,10 +489,10 @@ Public Class GpsManager
                     P.XUtm = Val(SubStrings(5))
                     P.YUtm = Val(SubStrings(3))
                     If NS = "S" Then P.YUtm = -P.YUtm
-                    TimePrec = Val(Mid((SubStrings(2)), 1, 2))
-                    Min = Val(Mid((SubStrings(2)), 3, 2))
+                    Hours = Val(Mid((SubStrings(2)), 1, 2))
+                    Minutes = Val(Mid((SubStrings(2)), 3, 2))
                     Dim s As Double = Val(Mid((SubStrings(2)), 5))
-                    P.TimeStamp = TimePrec * 3600 + Min * 60 + s
+                    P.TimeStamp = Hours * 3600 + Minutes * 60 + s
                     P.Valid = True
                     PDOP = 10
                     DecodeGPSString_GPGGA_TS = True
