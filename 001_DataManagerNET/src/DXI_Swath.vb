@@ -1067,7 +1067,7 @@ Friend Class DXI_Swath
         Dim IdSampleMax As Integer
         Dim IdOffsetChannel As Long
         Dim Campo As Integer
-        Dim Ch As Integer
+        Dim IdSweepAtX As Integer
 
         MyChannelArray = SystemConfig.ChannelsArray(0)
 
@@ -1094,10 +1094,9 @@ Friend Class DXI_Swath
                     For Campo = 0 To MyChannelArray.Channels.Count - 1
                         IdChannel = MyChannelArray.Channels(Campo).Id
 
-                        ' Ch holds a sweep number here and the buffer size further down.
-                        Ch = (X - XOffset(IdChannel)) / XCell(IdChannel) + 1 ' Id_Sweep del canale all ordinata minima
+                        IdSweepAtX = (X - XOffset(IdChannel)) / XCell(IdChannel) + 1 ' Id_Sweep del canale all ordinata minima
 
-                        If Ch >= 1 And Ch <= LastScan.Channels(IdChannel).IdSweepMax Then
+                        If IdSweepAtX >= 1 And IdSweepAtX <= LastScan.Channels(IdChannel).IdSweepMax Then
 
 
                             Camp_X = Camp_X + 1
@@ -1126,8 +1125,7 @@ Friend Class DXI_Swath
 
                         Next
 
-                        Ch = Camp_X * CampDepth
-                        ReDim J2Buffer(Ch)
+                        ReDim J2Buffer(Camp_X * CampDepth)
 
                         For CanaleIndex = 0 To MyChannelArray.Channels.Count - 1
 
