@@ -834,7 +834,7 @@ Module ReviewModule
         Dim Camp1 As Integer
         Dim Camp2 As Integer
         Dim J2Buffer1() As Single
-        Static ACQ_Sweep() As ACQ_Sweep
+        Static Stc1Gains() As ACQ_Sweep
 
         NFileInfo = FreeFile()
         ' The .prcs file is read once per swath. Each "<STC1>" line is followed by a channel id, a
@@ -843,18 +843,18 @@ Module ReviewModule
             NewSwath = False
             FileInfo = Path + "\" + "Swath_" + Mid(CStr(10000 + IdSwath), 2) + ".prcs"
             If My.Computer.FileSystem.FileExists(FileInfo) Then
-                ReDim ACQ_Sweep(MySystemConfig.Channels.Count)
+                ReDim Stc1Gains(MySystemConfig.Channels.Count)
 
                 FileOpen(NFileInfo, FileInfo, OpenMode.Input)
                 While EOF(NFileInfo) = False
                     If LineInput(NFileInfo) = "<STC1>" Then
                         Input(NFileInfo, IdChannel1)
                         Input(NFileInfo, n)
-                        ACQ_Sweep(IdChannel1) = New ACQ_Sweep
-                        ACQ_Sweep(IdChannel1).Camp = n
-                        ReDim ACQ_Sweep(IdChannel1).StndProcessedData(n)
+                        Stc1Gains(IdChannel1) = New ACQ_Sweep
+                        Stc1Gains(IdChannel1).Camp = n
+                        ReDim Stc1Gains(IdChannel1).StndProcessedData(n)
                         For j = 1 To n
-                            Input(NFileInfo, ACQ_Sweep(IdChannel1).StndProcessedData(j))
+                            Input(NFileInfo, Stc1Gains(IdChannel1).StndProcessedData(j))
                         Next
                         ApplyStc1Enabled(IdChannel1) = True
                     End If
@@ -868,7 +868,7 @@ Module ReviewModule
             ' JjMin is an absolute sample index, so the gains line up with true depth. DepthMin
             ' 0.10 with DepthCell 0.05 starts at gain 3.
             JjMin = DepthMin / DepthCell(IdChannel) + 1
-            JjMax = Math.Min(JjMin + CampDepth - 1, ACQ_Sweep(IdChannel).Camp)
+            JjMax = Math.Min(JjMin + CampDepth - 1, Stc1Gains(IdChannel).Camp)
             Camp1 = CampX * CampDepth
             ReDim J2Buffer1(Camp1)
             ' Samples are widened to Single through the DLL, scaled, and then narrowed back in
@@ -878,7 +878,7 @@ Module ReviewModule
             For k = 1 To CampX
                 For Jj = JjMin To JjMax
                     n = n + 1
-                    J2Buffer1(n) = J2Buffer1(n) * ACQ_Sweep(IdChannel).StndProcessedData(Jj)
+                    J2Buffer1(n) = J2Buffer1(n) * Stc1Gains(IdChannel).StndProcessedData(Jj)
                 Next
             Next
             ConvRealToInt2(Camp1, J2Buffer(1), J2Buffer1(1))
