@@ -664,7 +664,8 @@ Public Class DXI_In
             IDSample2 = 1
         End If
 
-        FilePointer = 256 + CampX * 4 + ((IdSample1 - 1) * CampX * CampY + (IdSWeepMin - 1) * CampY) * 2
+        ' WriteHeaderCScan writes a 257-byte header, and WriteFileCScan one byte past each plane.
+        FilePointer = 257 + CampX * 4 + IdSample1 - 1 + ((IdSample1 - 1) * CampX * CampY + (IdSWeepMin - 1) * CampY) * 2
 
         ReDim J2Buffer(ByteToRead)
         For Idx = 1 To ByteToRead
@@ -688,7 +689,7 @@ Public Class DXI_In
                     End If
                 Next
 
-                FilePointer = FilePointer + CampX * CampY * 2
+                FilePointer = FilePointer + CampX * CampY * 2 + 1
             Next
         End Using
         ReDim ListB1(0)
@@ -810,7 +811,7 @@ Public Class DXI_In
         If CurrentRec < NRecMax - 16 Then
             GetData = 1
 
-            CurrentRec = NRec + 12 + (IdSample1 - 1) * (SingleDataBytes)
+            CurrentRec = NRec + (IdSample1 - 1) * (SingleDataBytes)
             '   skip timestamp and channel information
 
             CurrentRec = CurrentRec + 2
