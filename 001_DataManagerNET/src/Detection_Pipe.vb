@@ -355,6 +355,10 @@ Public Class Detection_Pipe
                     MyIdChannel(MyNPoints) = Point.IdChannel
                 ElseIf Point.TCoord - MyTCoord(MyNPoints) > 0.02 Then
                     MyId = Point.IdTarget
+                    ' A full pipe drops its older half first, as in AddNewPoint.
+                    If MyNPoints = Detection_Max__points_L_Pipe Then
+                        Shift(Detection_Max__points_L_Pipe / 2)
+                    End If
                     MyNPoints += 1
                     MyTCoord(MyNPoints) = Point.TCoord
                     MyLCoord(MyNPoints) = Point.LCoord
@@ -373,6 +377,7 @@ Public Class Detection_Pipe
             MyDepth(MyNPoints) = Point.Depth
             MyIdChannel(MyNPoints) = Point.IdChannel
             MyPropVel(MyNPoints) = StandardPropVel
+            ComputeMeanCoordinates()
             AddPoint = True
         End If
 

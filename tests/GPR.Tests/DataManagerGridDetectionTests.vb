@@ -256,6 +256,17 @@ Public Class DataManagerGridDetectionTests
     End Sub
 
     <Fact>
+    Public Sub ClusteredPipeTakesItsMeansFromTheFirstPointAndRunsPastItsCapacity()
+        Dim Pipe As New Detection_Pipe
+        Pipe.Init(1, 0, "L", 0)
+        For I As Integer = 0 To 299
+            Assert.True(Pipe.AddPoint(New Detection_Point With {.IdTarget = 1, .TCoord = 0.1! * I, .LCoord = 0.5!, .Depth = 0.8!}))
+            If I = 0 Then Assert.Equal(0.8!, Pipe.MeanDepth)
+        Next
+        Assert.Equal(29.9!, Pipe.MyTCoord(Pipe.MyNPoints), 3)
+    End Sub
+
+    <Fact>
     Public Sub SoilStepOffKeepsTheProcessedData()
         Dim Zone As String = Nothing
         Dim Dm As DataManager = NewManager(2, Zone)
