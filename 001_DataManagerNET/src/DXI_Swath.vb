@@ -161,6 +161,7 @@ Friend Class DXI_Swath
             ' reset, so only the two newest are left out of the ResetData call.
             If MyScans(NScans).IsFull Then
                 NScans = NScans + 1
+                If NScans > UBound(MyScans) Then ReDim Preserve MyScans(2 * UBound(MyScans))
                 MyScans(NScans) = New DXI_Scan ' in realt se lo dimentichiamo qui non Viene rilasciato
                 LastScan = MyScans(NScans)
                 LastScan.MyDataType = MyDataType
@@ -219,8 +220,8 @@ Friend Class DXI_Swath
                         ByRef J2Buffer() As Short)
         Dim MyScan As DXI_Scan
         Dim IdSample As Integer
-        ' The static buffers are shared by all instances. Camp must stay within 4096 and
-        ' NScans within 2048.
+        ' The static buffers are shared by all instances. Camp must stay within 4096, and the sweep
+        ' tables grow with NScans.
         Static TmpJ2Buffer(4096) As Short
         Static SweepMax(2048) As Integer
         Static SweepMin(2048) As Integer
@@ -232,6 +233,7 @@ Friend Class DXI_Swath
 
         Camp = Math.Max(Camp, 1)
         MyScan = MyScans(1)
+        If NScans > UBound(SweepMax) Then ReDim SweepMax(NScans), SweepMin(NScans)
         For IdScan = 1 To NScans
             SweepMin(IdScan) = MyScans(IdScan).Channels(IdChannel).IdSweepMin
             SweepMax(IdScan) = MyScans(IdScan).Channels(IdChannel).IdSweepMax
@@ -471,7 +473,7 @@ Friend Class DXI_Swath
         ' These are the columns skipped in each buffer: TmpXMin 1.0, XMin 1.2 and cell 0.02
         ' skip 10.
         IdSweepMinF = (XMin - TmpXMin) / XCellF
-        IdSweepMin2F = (XMin - XMin2) / XCellF
+        IdSweepMin2F = (XMin - XMin2) / XCell2
         XCellF = Math.Min(XCellF, XCell2)
         CampX = (XMax - XMin) / XCellF
 

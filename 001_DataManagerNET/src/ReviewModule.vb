@@ -302,7 +302,7 @@ Module ReviewModule
         XCamp1 = X1In
         XCamp2 = X2In
         IdX1 = (XMin - X1In) / DeltaX
-        IdX2 = (XMin - X2In) / DeltaX
+        IdX2 = (XMin - X2In) / XCell
 
         XCell = Math.Min(DeltaX, XCell)
         CampX = CInt((XMax - XMin) / XCell)
@@ -340,7 +340,7 @@ Module ReviewModule
         Dim NCamp As Long
         Dim NCampX As Integer
         Dim NFile As Integer
-        Dim IdFile(512) As Integer
+        Dim IdFile(FilesScan.Count) As Integer
         Dim SF As ScanFileInfo
 
         ' The depth range is clamped to the samples a sweep holds in this DataType's files: the
@@ -616,7 +616,7 @@ Module ReviewModule
     ByRef DepthMax As Single, ByRef CampX As Integer, ByRef J2Buffer() As Short)
 
         Dim i As Integer
-        Dim IdScanFile(512) As Integer
+        Dim IdScanFile(FilesScan.Count) As Integer
         Dim NFile As Integer
         Dim NChannels As Integer
 
@@ -666,7 +666,7 @@ Module ReviewModule
             Exit Sub
         End If
         PathOut = Path + "\" + "Swath_" + Mid(CStr(10000 + IdSwath), 2)
-        ReDim IdCScan(512)
+        ReDim IdCScan(FilesScan.Count)
         ReDim J2Buffer(0)
         My.Computer.FileSystem.CreateDirectory(PathOut)
         Path1 = PathOut + "\" + "CScan_0" + CStr(Array.Id) + ".CScan"

@@ -166,6 +166,52 @@ Public Class DataManagerTests
         Assert.Equal(All(21), Window(1))
     End Sub
 
+    <Fact> Public Sub StoredCscanPlanesAreReadWhereTheWriterPutThem()
+        ' 3 sweeps of 2 channels in 3 planes (0.5 m apart); a value is 100 * plane + 10 * sweep + channel.
+        Dim FileName As String = Path.Combine(NewTempFolder(), "CScan_01.CScan")
+        Dim Cs As New DXI_In
+        Cs.WriteHeaderCScan(FileName, 3, 2, 3, 0.04!, 0.06!, 0.5!, New Single() {0, 1, 2, 3})
+        For Plane As Integer = 1 To 3
+            Dim J(6) As Short
+            For K As Integer = 1 To 6
+                J(K) = CShort(100 * Plane + 10 * ((K - 1) \ 2 + 1) + (K - 1) Mod 2 + 1)
+            Next
+            Cs.WriteFileCScan(FileName, 3, 2, 3, J)
+        Next
+        Dim Expected As Short() = {321, 322, 331, 332}
+        Dim NSweeps As Integer = 2, Values() As Short = Nothing
+        Cs.GetCScan(FileName, 3, 2, NSweeps, 0.5!, 0.5!, Values)
+        Assert.Equal(Expected, Values.Skip(1).Take(4).ToArray())
+        ' planes 2 and 3 together give the larger values, plane 3's
+        Cs.GetCScan(FileName, 3, 2, NSweeps, 0, 0.5!, Values)
+        Assert.Equal(Expected, Values.Skip(1).Take(4).ToArray())
+    End Sub
+
+    <Fact> Public Sub LongRecordingFillsMoreThan512Scans()
+        Dim Here As String = Directory.GetCurrentDirectory()
+        Directory.SetCurrentDirectory(NewTempFolder())
+        Try
+            ' MAX_SWEEPS 1 with 128 samples makes a scan of 4 sweeps, so 2100 sweeps fill 525 scans.
+            File.WriteAllLines("OneVision.Login", {"<MAX_SWEEPS>", "1"})
+            Dim Zone As String = ""
+            Dim Manager As DataManager = NewManager(Zone, 1, NSamp)
+            Manager.EnableInternalPositioning(True)
+            Assert.Equal(2100, RecordSwath(Manager, 1, NSamp, 2100, False))
+            Assert.True(Directory.GetFiles(Zone, "PRC_*.Scan").Length > 1024)
+            Manager.MakeCScanFiles(1)
+            Assert.True(File.Exists(Path.Combine(Zone, "Swath_0001", "CScan_01.CScan")))
+            Manager.SelectSwath(1)
+            Dim CampX, CampD As Integer, XMin As Single = 80, XMax As Single = 82, Depth() As Single = Nothing, V() As Short = Nothing
+            Manager.GetBscan(1, 1, XMin, XMax, 0, 10, CampX, CampD, Depth, V)
+            Assert.Equal(51, CampX)
+            Assert.True(MaxAbs(V) > 1000)
+        Finally
+            File.WriteAllLines("OneVision.Login", {"<MAX_SWEEPS>", "16000"})
+            NewManager(Nothing, 1, NSamp)
+            Directory.SetCurrentDirectory(Here)
+        End Try
+    End Sub
+
     <Fact> Public Sub ProcessThisSwathReplaysTheRawSweeps()
         Dim Zone As String = ""
         Dim Manager As DataManager = NewManager(Zone, NCh, NSamp)
