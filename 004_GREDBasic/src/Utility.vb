@@ -293,7 +293,7 @@ Public Function LimitedText(ByRef Ndecimal As Short, ByRef V As Single) As Strin
             If Mid(Ns, Ni, 1) = "," Then Mid(Ns, Ni, 1) = "."
         Next Ni
         For Ni = 1 To Len(Ns) - 2
-            If Mid(Ns, Ni, 3) = ".99" Then Ns = CLng(Vaux)
+            If Mid(Ns, Ni, Ndecimal + 2) = "." & StrDup(Ndecimal + 1, "9") Then Ns = CLng(Vaux)
         Next Ni
 
         Ntots = False
@@ -338,9 +338,9 @@ Public Function LimitedTextD(ByRef Ndecimal As Short, ByRef V As Double) As Stri
 
         If Math.Abs(V) > 0.01 Then
             For Ni = 1 To Len(Ns) - 3
-                ' Only a ".99" or ".00" followed by at least one more character triggers this, and
-                ' the text then becomes the rounded integer.
-                If Mid(Ns, Ni, 3) = ".99" Or Mid(Ns, Ni, 3) = ".00" Then Ns = CLng(V)
+                ' Only nines or zeros past the kept decimals, as in 5.999 or 5.0001 with two
+                ' decimals, make the text the rounded integer.
+                If Mid(Ns, Ni, Ndecimal + 2) = "." & StrDup(Ndecimal + 1, "9") Or Mid(Ns, Ni, Ndecimal + 2) = "." & StrDup(Ndecimal + 1, "0") Then Ns = CLng(V)
             Next Ni
         End If
         Dim Ntots As Boolean = False

@@ -82,6 +82,10 @@ Public Class GredImageUtilityTests
     Public Sub UnitsConvertAndFormat()
         Utility.Init(NewTempFolder())
         Try
+            ' decimals past the kept ones are cut; only a run of nines rounds up
+            Assert.Equal("5.99", Utility.ConvXToNewSTND(2, 5.991))
+            Assert.Equal("5.99", Utility.LimitedText(2, 5.991!))
+            Assert.Equal("6", Utility.ConvXToNewSTND(2, 5.9999))
             Utility.InitXUnits("FT")
             Assert.Equal("[ft]", Utility.NEW_X_AXIS)
             Assert.Equal("3.28", Utility.ConvXToNewSTND(2, 1.0))
