@@ -61,9 +61,8 @@ Module DecodeGpsString
         ' statements name the DLL without a path.
         ChDir(ApplicationPath)
         Dim Retc As Boolean = False
-        ' Lines shorter than 64 characters return False with Num_Sat 0. This applies to "$XY"
-        ' lines too.
-        If Len(Str) >= 64 Then
+        ' Lines shorter than 64 characters return False with Num_Sat 0, except "$XY" lines.
+        If Len(Str) >= 64 Or Mid(Str, 1, 3) = "$XY" Then
             Dim stLat, stLong, Sign_Lat, Gon_L, Sign_L, Nsat, HDOP, GeoidSep As String
             Dim Qual As Integer
             Dim Retval As Integer

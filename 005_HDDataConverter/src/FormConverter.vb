@@ -38,11 +38,12 @@ Public Class FormConverter
         obj = Runtime.InteropServices.GCHandle.FromIntPtr(intPtr)
         managed = CType(obj.Target, GPRConfigurationNET.GPR_System_Configuration)
         ' An empty DADs list marks a failed read. The native error text is then fetched into a
-        ' 512-character buffer and written only to the console.
+        ' 512-character buffer and shown, and Convert stays off.
         If managed.DADs.Count = 0 Then
             Dim ss As New System.Text.StringBuilder(512)
             lastError(ss)
-            Console.Write(ss)
+            MsgBox(ss.ToString, MsgBoxStyle.Exclamation)
+            CommandConvert.Enabled = False
         End If
     End Sub
     Private Sub FormConverter_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -168,7 +169,7 @@ Public Class FormConverter
             LabelPathOutput.Text = MissionPath & DirectorySeparator & "GRED_HD"
             DefineLimits()
         End If
-        CommandConvert.Enabled = (LabelXML.Text <> "")
+        CommandConvert.Enabled = (LabelXML.Text <> "") AndAlso SystemConfig.DADs.Count > 0
     End Sub
 
     Private Sub CommandConvert_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CommandConvert.Click
@@ -232,9 +233,8 @@ Public Class FormConverter
                 For i = 0 To files.Count - 1
                     Zone = Mid(files(i), Len(MissionPath) + 2)
                     OutName = MyOutputPath & DirectorySeparator & "Zone1.LineZero"
-                    ' CopyFile without overwrite throws when the destination exists. Every match
-                    ' goes to the same name, so a second .LineZero file raises.
-                    My.Computer.FileSystem.CopyFile(files(i), OutName)
+                    ' Every match goes to the same name, so the last .LineZero file is the one kept.
+                    My.Computer.FileSystem.CopyFile(files(i), OutName, True)
                 Next
 
                 Dim XCell As Single
@@ -381,7 +381,6 @@ Public Class FormConverter
                 CheckSwath = CheckSwath And (fileInfo.Length > 0)
             Next
         End If
-        CheckSwath = True
 
         If Not CheckSwath Then
             Comments.Add(CStr(IdSwath))
@@ -465,9 +464,8 @@ Err_ValidData:
         If Not oldMissionPath = "" And My.Computer.FileSystem.DirectoryExists(oldMissionPath) Then
             FolderBrowserDialog1.SelectedPath = oldMissionPath
         End If
-        ' Cancelling leaves SelectedPath unchanged, and the output label is still overwritten with
-        ' it.
-        FolderBrowserDialog1.ShowDialog()
+        ' Cancelling keeps the output folder as it was.
+        If FolderBrowserDialog1.ShowDialog() <> DialogResult.OK Then Exit Sub
         NewMissionPath = FolderBrowserDialog1.SelectedPath
         ' A typed folder that does not exist yet is created here.
         If Not My.Computer.FileSystem.DirectoryExists(NewMissionPath) And Not NewMissionPath = "" Then

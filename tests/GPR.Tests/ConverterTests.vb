@@ -46,16 +46,17 @@ Public Class ConverterTests
     End Sub
 
     ''' <summary>
-    ''' While one of the program's file or folder dialogs is open, sets what the user picks and closes it.
+    ''' While one of the program's file or folder dialogs is open, sets what the user picks and closes it
+    ''' with Result.
     ''' </summary>
-    Private Shared Sub Pick(ByVal Converter As FormConverter, ByVal Act As Action)
+    Private Shared Sub Pick(ByVal Converter As FormConverter, ByVal Act As Action, Optional ByVal Result As DialogResult = DialogResult.OK)
         Dim Timer As New Timer With {.Interval = 50}
         AddHandler Timer.Tick, Sub()
                                    For Each F As Form In Application.OpenForms
                                        If F IsNot Converter AndAlso F.Visible Then
                                            Timer.Stop()
                                            Act()
-                                           F.DialogResult = DialogResult.Cancel
+                                           F.DialogResult = Result
                                            Exit For
                                        End If
                                    Next
@@ -79,6 +80,10 @@ Public Class ConverterTests
             Assert.True(Converter.CommandConvert.Enabled)
 
             Dim Output As String = Path.Combine(Other, "Out")
+            ' a cancelled folder choice keeps the output folder
+            Pick(Converter, Sub() Converter.FolderBrowserDialog1.SelectedPath = Other, DialogResult.Cancel)
+            Converter.CommandSelectFolder.PerformClick()
+            Assert.Equal(Other & Path.DirectorySeparatorChar & "GRED_HD", Converter.LabelPathOutput.Text)
             Pick(Converter, Sub() Converter.FolderBrowserDialog1.SelectedPath = Output)
             Converter.CommandSelectFolder.PerformClick()
             Assert.Equal(Output, Converter.LabelPathOutput.Text)
@@ -88,11 +93,32 @@ Public Class ConverterTests
 
     <Fact>
     Public Sub BrokenXmlGivesEmptyConfigurationAndReason()
-        Dim Broken As String = Path.Combine(NewTempFolder(), "Broken.XML")
-        File.WriteAllText(Broken, "<GPR_System_Configuration Name=""X""><DAD")
+        Dim Survey As String = NewTempFolder()
+        Dim Mission As String = Path.Combine(Survey, "Mission")
+        Directory.CreateDirectory(Mission)
+        File.WriteAllText(Path.Combine(Mission, "Broken.XML"), "<GPR_System_Configuration Name=""X""><DAD")
+        File.WriteAllText(Path.Combine(Survey, "mission.dat"), Mission & vbCrLf)
+        Environment.SetEnvironmentVariable("GRED_3D_STREAM", Survey)
+        Dim Shown As Boolean = False
+        Dim Answer As New Timer With {.Interval = 50}
+        AddHandler Answer.Tick, Sub()
+                                    For Each F As Form In Application.OpenForms
+                                        If F.GetType().Name = "MessageBoxForm" Then
+                                            Shown = True
+                                            F.DialogResult = DialogResult.OK
+                                            Exit For
+                                        End If
+                                    Next
+                                End Sub
+        Answer.Start()
         Using Converter As New FormConverter
+            Converter.Show()
+            ' the reason is shown and Convert stays off
+            Assert.True(Shown)
+            Assert.False(Converter.CommandConvert.Enabled)
             Dim Config As GPRConfigurationNET.GPR_System_Configuration = Nothing
-            Converter.LoadXML(Broken, Config)
+            Converter.LoadXML(Path.Combine(Mission, "Broken.XML"), Config)
+            Answer.Dispose()
             Assert.Equal(0, Config.DADs.Count)
             Dim Reason As New StringBuilder(512)
             FormConverter.lastError(Reason)
@@ -112,11 +138,17 @@ Public Class ConverterTests
         Assert.Equal(1, Hemi)
         Assert.Equal(500000.0, E, 1)
         Assert.Equal(4649776.2, N, 1)
+        ' a short grid line gives its coordinates as they are
+        Assert.True(DecodeGpsString.DecodeGPSString_Stnd("$XY,100.5,200.25", Lon, Lat, Zone, Hemi, E, N, Alt, NSat, PDop))
+        Assert.Equal(100.5, E)
+        Assert.Equal(200.25, N)
     End Sub
 
     <Fact>
     Public Sub ConvertsMissionIntoSectionsPerChannel()
         Dim Mission As String = NewMission("TEST SYSTEM")
+        ' both .LineZero files go to Zone1.LineZero, the later one replacing the first
+        File.Copy(Path.Combine(Mission, "Zone.LineZero"), Path.Combine(Mission, "Zone2.LineZero"))
         Assert.Equal(1, Convert())
         Dim Output As String = Path.Combine(Mission, "GRED_HD")
         Assert.Equal(Expected("DT"), Names(Output, "*.DT"))
@@ -149,6 +181,18 @@ Public Class ConverterTests
             Assert.Equal(SampleValue(2, Trace, Reflector) * 10.0! / 32768.0!, Section.Data((Trace - 1) * 128 + Reflector), 4)
             Assert.Equal(0.0!, Section.Data((Trace - 1) * 128 + Reflector + 1))
         Next
+    End Sub
+
+    <Fact>
+    Public Sub SwathWithEmptyTimeStampsIsReportedAndNotConverted()
+        Dim Mission As String = NewMission("TEST SYSTEM")
+        For Each Stamps As String In Directory.GetFiles(Mission, "TS_0002_*.txt")
+            File.WriteAllText(Stamps, "")
+        Next
+        MissionData.Comments.Clear()
+        Convert()
+        Assert.Equal({"LA010001.DT", "LA020001.DT"}, Names(Path.Combine(Mission, "GRED_HD"), "*.DT"))
+        Assert.Equal("2", MissionData.Comments(1))
     End Sub
 
     <Fact>
