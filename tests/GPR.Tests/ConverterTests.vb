@@ -99,22 +99,13 @@ Public Class ConverterTests
         File.WriteAllText(Path.Combine(Mission, "Broken.XML"), "<GPR_System_Configuration Name=""X""><DAD")
         File.WriteAllText(Path.Combine(Survey, "mission.dat"), Mission & vbCrLf)
         Environment.SetEnvironmentVariable("GRED_3D_STREAM", Survey)
-        Dim Shown As Boolean = False
-        Dim Answer As New Timer With {.Interval = 50}
-        AddHandler Answer.Tick, Sub()
-                                    For Each F As Form In Application.OpenForms
-                                        If F.GetType().Name = "MessageBoxForm" Then
-                                            Shown = True
-                                            F.DialogResult = DialogResult.OK
-                                            Exit For
-                                        End If
-                                    Next
-                                End Sub
+        Dim Boxes As New List(Of Form)
+        Dim Answer As Timer = AnswerMessageBoxes(Boxes)
         Answer.Start()
         Using Converter As New FormConverter
             Converter.Show()
             ' the reason is shown and Convert stays off
-            Assert.True(Shown)
+            Assert.Single(Boxes)
             Assert.False(Converter.CommandConvert.Enabled)
             Dim Config As GPRConfigurationNET.GPR_System_Configuration = Nothing
             Converter.LoadXML(Path.Combine(Mission, "Broken.XML"), Config)

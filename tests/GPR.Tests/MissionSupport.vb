@@ -121,16 +121,7 @@ Public Module MissionSupport
     ''' </summary>
     Public Function Convert(Optional ByVal Setup As Action(Of HD_DataConverter.FormConverter) = Nothing) As Integer
         Dim Boxes As New List(Of Form)
-        Dim Answer As New Timer With {.Interval = 50}
-        AddHandler Answer.Tick, Sub()
-                                    For Each F As Form In Application.OpenForms
-                                        If F.GetType().Name = "MessageBoxForm" AndAlso Not Boxes.Contains(F) Then
-                                            Boxes.Add(F)
-                                            F.DialogResult = DialogResult.Yes
-                                            Exit For
-                                        End If
-                                    Next
-                                End Sub
+        Dim Answer As Timer = AnswerMessageBoxes(Boxes)
         Dim Converter As New HD_DataConverter.FormConverter
         Try
             Converter.Show()
@@ -144,6 +135,22 @@ Public Module MissionSupport
             Converter.Dispose()
         End Try
         Return Boxes.Count
+    End Function
+
+    ''' <summary>A timer, not yet started, that answers each message box the program shows with Yes and
+    ''' adds it to Boxes.</summary>
+    Public Function AnswerMessageBoxes(ByVal Boxes As List(Of Form)) As Timer
+        Dim Answer As New Timer With {.Interval = 50}
+        AddHandler Answer.Tick, Sub()
+                                    For Each F As Form In Application.OpenForms
+                                        If F.GetType().Name = "MessageBoxForm" AndAlso Not Boxes.Contains(F) Then
+                                            Boxes.Add(F)
+                                            F.DialogResult = DialogResult.Yes
+                                            Exit For
+                                        End If
+                                    Next
+                                End Sub
+        Return Answer
     End Function
 
 End Module
