@@ -886,8 +886,8 @@ Public Class BScan_Basic_Functions
 
                 ElseIf CoordOutLab = "<PROCESS>" Then
                     Param += 1
-                    ' The command is on the line after its tag. Buffer has 64 slots, so a header
-                    ' holds at most 64 commands.
+                    ' The command is on the line after its tag. Buffer doubles when full.
+                    If Param > UBound(Buffer) Then ReDim Preserve Buffer(2 * UBound(Buffer))
                     Buffer(Param) = LineInput(FileNumber)
                     ProcessCommands.Add(Buffer(Param))
 
@@ -1869,9 +1869,12 @@ Public Class BScan_Basic_Functions
 
         For IdSWeep = 1 To KDelta
 
-            ' The last character always closes the final token, even when it is a space. The loop
-            ' below trims such trailing spaces.
-            If IdSWeep = KDelta Then
+            ' A space with no character since the last token (a run of spaces) opens no token.
+            ' Otherwise the last character always closes the final token, even when it is a
+            ' space. The loop below trims such trailing spaces.
+            If Mid(CommandIn, IdSWeep, 1) = " " And KAD < Offset Then
+                Offset = IdSWeep + 1
+            ElseIf IdSWeep = KDelta Then
                 NCommands += 1
                 KAD = IdSWeep
                 CommandOut(NCommands) = Mid(CommandIn, Offset, (KAD - Offset + 1))

@@ -85,6 +85,14 @@ Public Class BScanTests
         Assert.Equal(1, R.NInheritedCommands)
         Assert.Equal("CLEAR_Y", CStr(R.ProcessCommands(1)))
         Assert.False(R.File_ReOpenWithThisExtension("V02"))
+        ' A copy saved after more than 64 commands reopens with all of them.
+        For k As Integer = 1 To 64
+            B.Process_Manager("CLEAR_Y")
+        Next
+        B.File_SaveHD3("02")
+        R = Opened(W.Directory, "LM010001.DT", False)
+        Assert.True(R.File_ReOpenWithThisExtension("V02"))
+        Assert.Equal(65, R.ProcessCommands.Count)
     End Sub
 
     <Fact>
